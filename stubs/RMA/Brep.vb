@@ -74,6 +74,16 @@ Namespace RMA.OpenNURBS
       Throw New NotImplementedException()
     End Function
 
+    ''' <summary>Sum of the faces' areas (inside their loops when trimmed).</summary>
+    Public Function Area() As Double
+      Throw New NotImplementedException()
+    End Function
+
+    ''' <summary>Enclosed volume when closed, else 0.</summary>
+    Public Function Volume() As Double
+      Throw New NotImplementedException()
+    End Function
+
     Public Function IsSolid() As Boolean
       Throw New NotImplementedException()
     End Function

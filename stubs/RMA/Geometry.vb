@@ -506,6 +506,19 @@ Namespace RMA.OpenNURBS
   Public Class OnSphere
     Public plane As OnPlane = New OnPlane()
     Public radius As Double = 1.0
+
+    ''' <summary>The sphere as a grid of 64 x 32 cells: longitude along u, latitude along v.</summary>
+    Public Function SurfaceForm() As OnSurface
+      Dim grid As On3dPoint(,) = New On3dPoint(64, 32) {}
+      For i As Integer = 0 To 64
+        Dim lon As Double = 2 * Math.PI * (i Mod 64) / 64
+        For j As Integer = 0 To 32
+          Dim lat As Double = -0.5 * Math.PI + Math.PI * j / 32
+          grid(i, j) = plane.PointAt(radius * Math.Cos(lat) * Math.Cos(lon), radius * Math.Cos(lat) * Math.Sin(lon), radius * Math.Sin(lat))
+        Next
+      Next
+      Return New OnNurbsSurface(grid, New OnInterval(0, 2 * Math.PI), New OnInterval(-0.5 * Math.PI, 0.5 * Math.PI))
+    End Function
   End Class
 
   Public Class OnMeshParameters
