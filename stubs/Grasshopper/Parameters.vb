@@ -46,10 +46,6 @@ Namespace Grasshopper.Kernel.Parameters
       MyBase.New(New GH_InstanceDescription("Line", "Ln", "Contains a collection of lines", "Params", "Geometry"), False)
     End Sub
 
-    ''' <summary>The infinite line through the segment, clipped to the box; Nothing when it misses.</summary>
-    Public Shared Function LineThroughBox(ByVal line As IOnLine, ByVal box As IOnBoundingBox) As OnLine
-      Throw New NotImplementedException()
-    End Function
   End Class
 
   Public Class Param_Plane
@@ -110,26 +106,6 @@ Namespace Grasshopper.Kernel.Parameters
     Inherits GH_PersistentParam(Of GH_Interval2D)
     Public Sub New()
       MyBase.New(New GH_InstanceDescription("Domain²", "Dom²", "Contains a collection of two-dimensional domains", "Params", "Primitive"), False)
-    End Sub
-  End Class
-
-End Namespace
-
-Namespace Grasshopper.Kernel.Geometry
-
-  ''' <summary>Moves geometry near the origin for robust computation, and back.</summary>
-  Public Class GH_SanityXForm
-    Public Function CreateSanityXForms(ByVal box As IOnBoundingBox) As Boolean
-      Throw New NotImplementedException()
-    End Function
-    Public Sub MakeSane(ByVal geometry As OnGeometry)
-      Throw New NotImplementedException()
-    End Sub
-    Public Sub MakeSane(ByVal plane As OnPlane)
-      Throw New NotImplementedException()
-    End Sub
-    Public Sub MakeInsane(ByVal geometry As OnGeometry)
-      Throw New NotImplementedException()
     End Sub
   End Class
 
