@@ -89,8 +89,8 @@ Namespace RMA.OpenNURBS
       Dim i, j As Integer, s, t As Double
       Locate(m_u, u, i, s)
       Locate(m_v, v, j, t)
-      Dim du As On3dVector = (Bilinear(i + 1, j, 0, t) - Bilinear(i, j, 0, t))
-      Dim dv As On3dVector = (Bilinear(i, j + 1, s, 0) - Bilinear(i, j, s, 0))
+      Dim du As On3dVector = Bilinear(i, j, 1, t) - Bilinear(i, j, 0, t)
+      Dim dv As On3dVector = Bilinear(i, j, s, 1) - Bilinear(i, j, s, 0)
       Dim n As On3dVector = OnUtil.ON_CrossProduct(du, dv)
       If Not n.Unitize() Then
         ' Degenerate cell side (a pole): use the cell's diagonals instead.
