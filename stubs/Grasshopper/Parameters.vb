@@ -54,9 +54,44 @@ Namespace Grasshopper.Kernel.Parameters
       MyBase.New(New GH_InstanceDescription("Plane", "Pln", "Contains a collection of planes", "Params", "Geometry"), False)
     End Sub
 
-    ''' <summary>A plane surface over the plane's section of the box; Nothing when the plane misses it.</summary>
+    ''' <summary>
+    ''' A plane surface over the plane's section of the box: the section polygon's extents in the
+    ''' plane's coordinates. Nothing when the plane misses the box.
+    ''' </summary>
     Public Shared Function PlaneThroughBox(ByVal plane As IOnPlane, ByVal box As IOnBoundingBox) As OnPlaneSurface
-      Throw New NotImplementedException()
+      If plane Is Nothing OrElse box Is Nothing OrElse Not box.IsValid() Then Return Nothing
+      Dim corners As New List(Of On3dPoint)
+      For k As Integer = 0 To 7
+        corners.Add(New On3dPoint(If((k And 1) = 0, box.m_min.x, box.m_max.x), If((k And 2) = 0, box.m_min.y, box.m_max.y), If((k And 4) = 0, box.m_min.z, box.m_max.z)))
+      Next
+      Dim section As New List(Of On3dPoint)
+      ' The twelve edges join corners that differ in one bit.
+      For a As Integer = 0 To 7
+        For Each bit As Integer In New Integer() {1, 2, 4}
+          If (a And bit) <> 0 Then Continue For
+          Dim p0 As On3dPoint = corners(a), p1 As On3dPoint = corners(a Or bit)
+          Dim d0 As Double = (p0 - plane.origin) * plane.zaxis
+          Dim d1 As Double = (p1 - plane.origin) * plane.zaxis
+          If d0 = 0 AndAlso d1 = 0 Then
+            section.Add(p0) : section.Add(p1)
+          ElseIf (d0 <= 0 AndAlso d1 >= 0) OrElse (d0 >= 0 AndAlso d1 <= 0) Then
+            section.Add(p0 + (p1 - p0) * (d0 / (d0 - d1)))
+          End If
+        Next
+      Next
+      If section.Count = 0 Then Return Nothing
+      Dim s0 As Double = Double.MaxValue, s1 As Double = Double.MinValue
+      Dim t0 As Double = Double.MaxValue, t1 As Double = Double.MinValue
+      For Each p As On3dPoint In section
+        Dim s As Double, t As Double
+        plane.ClosestPointTo(p, s, t)
+        s0 = Math.Min(s0, s) : s1 = Math.Max(s1, s)
+        t0 = Math.Min(t0, t) : t1 = Math.Max(t1, t)
+      Next
+      Dim srf As New OnPlaneSurface(plane)
+      srf.SetExtents(0, New OnInterval(s0, s1))
+      srf.SetExtents(1, New OnInterval(t0, t1))
+      Return srf
     End Function
   End Class
 

@@ -85,6 +85,12 @@ Namespace Grasshopper.Kernel.Types
     Public Overrides Function Duplicate() As IGH_Goo
       Return New GH_Number(Value)
     End Function
+    Public Overrides Function CastFrom(ByVal source As Object) As Boolean
+      Return GH_GooConvert.ToDouble(source, Value)
+    End Function
+    Public Overrides Function ToString() As String
+      Return GH_GooConvert.Fmt(Value)
+    End Function
     Public Overrides ReadOnly Property IsValid() As Boolean
       Get
         Return Not Double.IsNaN(Value)
@@ -114,6 +120,16 @@ Namespace Grasshopper.Kernel.Types
     Public Overrides Function Duplicate() As IGH_Goo
       Return New GH_Integer(Value)
     End Function
+    ''' <summary>From integers, booleans and numbers (rounded).</summary>
+    Public Overrides Function CastFrom(ByVal source As Object) As Boolean
+      Dim d As Double
+      If Not GH_GooConvert.ToDouble(source, d) Then Return False
+      Value = CInt(Math.Round(d))
+      Return True
+    End Function
+    Public Overrides Function ToString() As String
+      Return Value.ToString(Globalization.CultureInfo.InvariantCulture)
+    End Function
     Public Overrides ReadOnly Property IsValid() As Boolean
       Get
         Return True
@@ -142,6 +158,17 @@ Namespace Grasshopper.Kernel.Types
     End Sub
     Public Overrides Function Duplicate() As IGH_Goo
       Return New GH_Boolean(Value)
+    End Function
+    ''' <summary>From booleans, and from numbers (non-zero is True).</summary>
+    Public Overrides Function CastFrom(ByVal source As Object) As Boolean
+      If TypeOf source Is String Then Return Boolean.TryParse(CStr(source), Value)
+      Dim d As Double
+      If Not GH_GooConvert.ToDouble(source, d) Then Return False
+      Value = (d <> 0)
+      Return True
+    End Function
+    Public Overrides Function ToString() As String
+      Return If(Value, "True", "False")
     End Function
     Public Overrides ReadOnly Property IsValid() As Boolean
       Get
@@ -174,6 +201,23 @@ Namespace Grasshopper.Kernel.Types
     End Sub
     Public Overrides Function Duplicate() As IGH_Goo
       Return New GH_Point(Point)
+    End Function
+    Public Overrides Function CastFrom(ByVal source As Object) As Boolean
+      If TypeOf source Is GH_Point Then source = CType(source, GH_Point).Point
+      If TypeOf source Is GH_Vector Then source = CType(source, GH_Vector).Value
+      If TypeOf source Is IOn3dPoint Then
+        Point = New On3dPoint(CType(source, IOn3dPoint))
+        Return True
+      End If
+      If TypeOf source Is On3dVector Then
+        Dim v As On3dVector = CType(source, On3dVector)
+        Point = New On3dPoint(v.x, v.y, v.z)
+        Return True
+      End If
+      Return False
+    End Function
+    Public Overrides Function ToString() As String
+      Return If(Point Is Nothing, "Null point", Point.ToString())
     End Function
     Public Overrides ReadOnly Property IsValid() As Boolean
       Get
@@ -209,6 +253,23 @@ Namespace Grasshopper.Kernel.Types
     Public Overrides Function Duplicate() As IGH_Goo
       Return New GH_Vector(Value)
     End Function
+    Public Overrides Function CastFrom(ByVal source As Object) As Boolean
+      If TypeOf source Is GH_Vector Then source = CType(source, GH_Vector).Value
+      If TypeOf source Is GH_Point Then source = CType(source, GH_Point).Point
+      If TypeOf source Is On3dVector Then
+        Value = New On3dVector(CType(source, On3dVector))
+        Return True
+      End If
+      If TypeOf source Is IOn3dPoint Then
+        Dim p As IOn3dPoint = CType(source, IOn3dPoint)
+        Value = New On3dVector(p.x, p.y, p.z)
+        Return True
+      End If
+      Return False
+    End Function
+    Public Overrides Function ToString() As String
+      Return If(Value Is Nothing, "Null vector", Value.ToString())
+    End Function
     Public Overrides ReadOnly Property IsValid() As Boolean
       Get
         Return Value IsNot Nothing
@@ -240,6 +301,22 @@ Namespace Grasshopper.Kernel.Types
     End Function
     Public Overrides Function Duplicate() As IGH_Goo
       Return New GH_Curve(Curve)
+    End Function
+    ''' <summary>From curves (copied) and lines (as two-point curves).</summary>
+    Public Overrides Function CastFrom(ByVal source As Object) As Boolean
+      If TypeOf source Is GH_Curve Then source = CType(source, GH_Curve).Curve
+      If TypeOf source Is IOnCurve Then
+        Curve = CType(source, IOnCurve).DuplicateCurve()
+        Return True
+      End If
+      If TypeOf source Is IOnLine Then
+        Curve = New OnLineCurve(CType(source, IOnLine))
+        Return True
+      End If
+      Return False
+    End Function
+    Public Overrides Function ToString() As String
+      Return If(Curve Is Nothing, "Null curve", Curve.ToString())
     End Function
     Public Overrides ReadOnly Property IsValid() As Boolean
       Get
@@ -300,6 +377,28 @@ Namespace Grasshopper.Kernel.Types
     Public Overrides Function Duplicate() As IGH_Goo
       Return DuplicateSurfaceGeometry()
     End Function
+    ''' <summary>From surfaces, spheres, faces, and breps of one face (copied).</summary>
+    Public Overrides Function CastFrom(ByVal source As Object) As Boolean
+      If TypeOf source Is GH_Surface Then source = CType(source, GH_Surface).BRep
+      If TypeOf source Is GH_Brep Then source = CType(source, GH_Brep).BRep
+      If TypeOf source Is OnSphere Then source = CType(source, OnSphere).SurfaceForm()
+      If TypeOf source Is IOnBrepFace Then
+        BRep = CType(source, IOnBrepFace).BrepForm()
+        Return BRep IsNot Nothing
+      End If
+      If TypeOf source Is IOnSurface Then
+        BRep = CType(source, IOnSurface).BrepForm()
+        Return BRep IsNot Nothing
+      End If
+      If TypeOf source Is IOnBrep AndAlso CType(source, IOnBrep).m_F.Count = 1 Then
+        BRep = New OnBrep(CType(source, IOnBrep))
+        Return True
+      End If
+      Return False
+    End Function
+    Public Overrides Function ToString() As String
+      Return GH_GooConvert.BrepText(If(BRep IsNot Nothing AndAlso BRep.m_F.Count > 0 AndAlso Trimmed, "Trimmed surface", "Surface"), BRep)
+    End Function
     Public Overrides ReadOnly Property IsValid() As Boolean
       Get
         Return BRep IsNot Nothing AndAlso BRep.IsValid()
@@ -334,6 +433,28 @@ Namespace Grasshopper.Kernel.Types
     Public Overrides Function Duplicate() As IGH_Goo
       Return New GH_Brep(BRep)
     End Function
+    ''' <summary>From breps, surfaces, spheres and boxes (copied).</summary>
+    Public Overrides Function CastFrom(ByVal source As Object) As Boolean
+      If TypeOf source Is GH_Brep Then source = CType(source, GH_Brep).BRep
+      If TypeOf source Is GH_Surface Then source = CType(source, GH_Surface).BRep
+      If TypeOf source Is OnSphere Then source = CType(source, OnSphere).SurfaceForm()
+      If TypeOf source Is GH_Box Then
+        BRep = CType(source, GH_Box).BrepForm()
+        Return True
+      End If
+      If TypeOf source Is IOnBrep Then
+        BRep = New OnBrep(CType(source, IOnBrep))
+        Return True
+      End If
+      If TypeOf source Is IOnSurface Then
+        BRep = CType(source, IOnSurface).BrepForm()
+        Return BRep IsNot Nothing
+      End If
+      Return False
+    End Function
+    Public Overrides Function ToString() As String
+      Return GH_GooConvert.BrepText("Brep", BRep)
+    End Function
     Public Overrides ReadOnly Property IsValid() As Boolean
       Get
         Return BRep IsNot Nothing AndAlso BRep.IsValid()
@@ -367,6 +488,58 @@ Namespace Grasshopper.Kernel.Types
     Public X As OnInterval = New OnInterval(0, 1)
     Public Y As OnInterval = New OnInterval(0, 1)
     Public Z As OnInterval = New OnInterval(0, 1)
+
+    Public Sub New()
+    End Sub
+    ''' <summary>The world-aligned box between two corners.</summary>
+    Public Sub New(ByVal a As IOn3dPoint, ByVal b As IOn3dPoint)
+      X = New OnInterval(Math.Min(a.x, b.x), Math.Max(a.x, b.x))
+      Y = New OnInterval(Math.Min(a.y, b.y), Math.Max(a.y, b.y))
+      Z = New OnInterval(Math.Min(a.z, b.z), Math.Max(a.z, b.z))
+    End Sub
+
+    ''' <summary>A brep of the six sides: one plane surface each, facing out, then the topology rebuilt.</summary>
+    Public Function BrepForm() As OnBrep
+      Dim ax As On3dVector = Plane.xaxis, ay As On3dVector = Plane.yaxis, az As On3dVector = Plane.zaxis
+      Dim b As New OnBrep()
+      ' Each side: its origin, two in-plane axes whose cross product points out, and their intervals.
+      AddSide(b, Plane.PointAt(0, 0, Z.Min()), ay, ax, Y, X)
+      AddSide(b, Plane.PointAt(0, 0, Z.Max()), ax, ay, X, Y)
+      AddSide(b, Plane.PointAt(0, Y.Min(), 0), ax, az, X, Z)
+      AddSide(b, Plane.PointAt(0, Y.Max(), 0), az, ax, Z, X)
+      AddSide(b, Plane.PointAt(X.Min(), 0, 0), az, ay, Z, Y)
+      AddSide(b, Plane.PointAt(X.Max(), 0, 0), ay, az, Y, Z)
+      b.RebuildTopology()
+      Return b
+    End Function
+
+    Private Shared Sub AddSide(ByVal b As OnBrep, ByVal origin As On3dPoint, ByVal s As On3dVector, ByVal t As On3dVector, ByVal si As OnInterval, ByVal ti As OnInterval)
+      Dim srf As New OnPlaneSurface(New OnPlane(origin, s, t))
+      srf.SetExtents(0, si)
+      srf.SetExtents(1, ti)
+      b.NewFace(b.AddSurface(srf))
+    End Sub
+
+    ''' <summary>From boxes, and from bounding boxes as world-aligned boxes.</summary>
+    Public Overrides Function CastFrom(ByVal source As Object) As Boolean
+      If TypeOf source Is GH_Box Then
+        Dim o As GH_Box = CType(source, GH_Box).DuplicateBoxGeometry()
+        Plane = o.Plane : X = o.X : Y = o.Y : Z = o.Z
+        Return True
+      End If
+      If TypeOf source Is IOnBoundingBox AndAlso CType(source, IOnBoundingBox).IsValid() Then
+        Dim bb As IOnBoundingBox = CType(source, IOnBoundingBox)
+        Dim o As New GH_Box(bb.m_min, bb.m_max)
+        Plane = o.Plane : X = o.X : Y = o.Y : Z = o.Z
+        Return True
+      End If
+      Return False
+    End Function
+    Public Overrides Function ToString() As String
+      Dim text As String = String.Format("Box {0}", Boundingbox)
+      If Plane.zaxis.z < 1 - 0.000000001 OrElse Plane.xaxis.x < 1 - 0.000000001 Then text &= " on plane " & Plane.ToString()
+      Return text
+    End Function
 
     Public Function DuplicateBoxGeometry() As GH_Box
       Dim b As New GH_Box()
@@ -443,8 +616,14 @@ Namespace Grasshopper.Kernel.Types
         Return "Plane"
       End Get
     End Property
+    ''' <summary>From planes (copied).</summary>
     Public Function CastFrom(ByVal source As Object) As Boolean Implements IGH_Goo.CastFrom
-      Return False
+      If Not TypeOf source Is IOnPlane Then Return False
+      Dim p As IOnPlane = CType(source, IOnPlane)
+      origin = New On3dPoint(p.origin)
+      xaxis = New On3dVector(p.xaxis) : yaxis = New On3dVector(p.yaxis) : zaxis = New On3dVector(p.zaxis)
+      UpdateEquation()
+      Return True
     End Function
     Public Function CastTo(Of T)(ByRef target As T) As Boolean Implements IGH_Goo.CastTo
       Return False
@@ -486,7 +665,17 @@ Namespace Grasshopper.Kernel.Types
         Return "Line"
       End Get
     End Property
+    ''' <summary>From lines, and from curves as the segment between their ends.</summary>
     Public Function CastFrom(ByVal source As Object) As Boolean Implements IGH_Goo.CastFrom
+      If TypeOf source Is GH_Curve Then source = CType(source, GH_Curve).Curve
+      If TypeOf source Is IOnLine Then
+        from = New On3dPoint(CType(source, IOnLine).from) : [to] = New On3dPoint(CType(source, IOnLine).[to])
+        Return True
+      End If
+      If TypeOf source Is IOnCurve Then
+        from = CType(source, IOnCurve).PointAtStart() : [to] = CType(source, IOnCurve).PointAtEnd()
+        Return True
+      End If
       Return False
     End Function
     Public Function CastTo(Of T)(ByRef target As T) As Boolean Implements IGH_Goo.CastTo
@@ -529,8 +718,11 @@ Namespace Grasshopper.Kernel.Types
         Return "Interval"
       End Get
     End Property
+    ''' <summary>From intervals (copied).</summary>
     Public Function CastFrom(ByVal source As Object) As Boolean Implements IGH_Goo.CastFrom
-      Return False
+      If Not TypeOf source Is OnInterval Then Return False
+      m_t(0) = CType(source, OnInterval).m_t(0) : m_t(1) = CType(source, OnInterval).m_t(1)
+      Return True
     End Function
     Public Function CastTo(Of T)(ByRef target As T) As Boolean Implements IGH_Goo.CastTo
       Return False
@@ -576,6 +768,14 @@ Namespace Grasshopper.Kernel.Types
     Public Overrides Function Duplicate() As IGH_Goo
       Return DuplicateInterval()
     End Function
+    Public Overrides Function CastFrom(ByVal source As Object) As Boolean
+      If Not TypeOf source Is GH_Interval2D Then Return False
+      U = New OnInterval(CType(source, GH_Interval2D).U) : V = New OnInterval(CType(source, GH_Interval2D).V)
+      Return True
+    End Function
+    Public Overrides Function ToString() As String
+      Return String.Format("U: {0}, V: {1}", U, V)
+    End Function
     Public Overrides ReadOnly Property IsValid() As Boolean
       Get
         Return True
@@ -591,6 +791,160 @@ Namespace Grasshopper.Kernel.Types
         Return "Domain²"
       End Get
     End Property
+  End Class
+
+  ''' <summary>The conversions the solve machinery makes between goo, numbers and raw geometry.</summary>
+  Friend Class GH_GooConvert
+
+    ''' <summary>A number rounded to four decimals, without trailing zeros.</summary>
+    Public Shared Function Fmt(ByVal d As Double) As String
+      Dim r As Double = Math.Round(d, 4)
+      If r = 0 Then r = 0
+      Return r.ToString("0.####", Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>A number from number, integer or boolean goo, or from a plain number, boolean or text.</summary>
+    Public Shared Function ToDouble(ByVal source As Object, ByRef value As Double) As Boolean
+      If TypeOf source Is GH_Number Then source = CType(source, GH_Number).Value
+      If TypeOf source Is GH_Integer Then source = CType(source, GH_Integer).Value
+      If TypeOf source Is GH_Boolean Then source = CType(source, GH_Boolean).Value
+      If TypeOf source Is Boolean Then
+        value = If(CBool(source), 1.0, 0.0)
+        Return True
+      End If
+      If TypeOf source Is Double OrElse TypeOf source Is Single OrElse TypeOf source Is Integer OrElse TypeOf source Is Long OrElse TypeOf source Is Short OrElse TypeOf source Is Decimal Then
+        value = CDbl(source)
+        Return True
+      End If
+      If TypeOf source Is String Then Return Double.TryParse(CStr(source), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, value)
+      Return False
+    End Function
+
+    ''' <summary>Raw geometry as the goo that holds it; Nothing for anything else.</summary>
+    Public Shared Function GeometryGoo(ByVal value As Object) As IGH_Goo
+      If TypeOf value Is IGH_GeometricGoo Then Return CType(value, IGH_Goo)
+      Dim goo As GH_Goo = Nothing
+      If TypeOf value Is IOnBrep Then
+        goo = New GH_Brep()
+      ElseIf TypeOf value Is IOnSurface OrElse TypeOf value Is OnSphere OrElse TypeOf value Is IOnBrepFace Then
+        goo = New GH_Surface()
+      ElseIf TypeOf value Is IOnCurve Then
+        goo = New GH_Curve()
+      ElseIf TypeOf value Is IOn3dPoint Then
+        goo = New GH_Point()
+      ElseIf TypeOf value Is IOnPlane Then
+        Dim pl As New GH_Plane()
+        If pl.CastFrom(value) Then Return pl
+      ElseIf TypeOf value Is IOnLine Then
+        Dim ln As New GH_Line()
+        If ln.CastFrom(value) Then Return ln
+      End If
+      If goo IsNot Nothing AndAlso goo.CastFrom(value) Then Return goo
+      Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' The goo as the asked type: the goo itself (geometry copied), a number, integer or boolean from
+    ''' number, integer or boolean goo, raw geometry (a copy) from its goo, or a new goo of the asked
+    ''' type cast from it.
+    ''' </summary>
+    Public Shared Function TryConvert(ByVal goo As IGH_Goo, ByVal target As Type, ByRef result As Object) As Boolean
+      If goo Is Nothing Then Return False
+      If target.IsInstanceOfType(goo) Then
+        result = If(TypeOf goo Is IGH_GeometricGoo, goo.Duplicate(), goo)
+        Return True
+      End If
+      Dim d As Double
+      If target Is GetType(Double) OrElse target Is GetType(Integer) OrElse target Is GetType(Boolean) Then
+        If TypeOf goo Is GH_Number OrElse TypeOf goo Is GH_Integer OrElse TypeOf goo Is GH_Boolean Then
+          ToDouble(goo, d)
+          If target Is GetType(Double) Then result = d
+          If target Is GetType(Integer) Then result = CInt(Math.Round(d))
+          If target Is GetType(Boolean) Then result = (d <> 0)
+          Return True
+        End If
+        Return False
+      End If
+      If target Is GetType(String) Then
+        result = goo.ToString()
+        Return True
+      End If
+      Dim raw As Object = RawGeometry(goo, target)
+      If raw IsNot Nothing Then
+        result = raw
+        Return True
+      End If
+      If GetType(IGH_Goo).IsAssignableFrom(target) AndAlso Not target.IsAbstract AndAlso Not target.IsInterface AndAlso target.GetConstructor(Type.EmptyTypes) IsNot Nothing Then
+        Dim g As IGH_Goo = CType(Activator.CreateInstance(target), IGH_Goo)
+        If g.CastFrom(goo) Then
+          result = g
+          Return True
+        End If
+      End If
+      Return False
+    End Function
+
+    ''' <summary>A copy of the geometry the goo holds, when it is of the asked type.</summary>
+    Private Shared Function RawGeometry(ByVal goo As IGH_Goo, ByVal target As Type) As Object
+      If TypeOf goo Is GH_Curve AndAlso CType(goo, GH_Curve).Curve IsNot Nothing Then
+        If target.IsInstanceOfType(CType(goo, GH_Curve).Curve) Then Return CType(goo, GH_Curve).Curve.DuplicateCurve()
+      ElseIf TypeOf goo Is GH_Line Then
+        If target.IsAssignableFrom(GetType(OnLineCurve)) Then Return New OnLineCurve(CType(goo, GH_Line))
+      ElseIf TypeOf goo Is GH_Surface AndAlso CType(goo, GH_Surface).BRep IsNot Nothing Then
+        Dim s As GH_Surface = CType(goo, GH_Surface)
+        If target.IsAssignableFrom(GetType(OnBrep)) Then Return New OnBrep(s.BRep)
+        If target.IsInstanceOfType(s.Surface) Then
+          Dim copy As OnSurface = s.Surface.DuplicateSurface()
+          If target.IsInstanceOfType(copy) Then Return copy
+          Return s.Surface
+        End If
+      ElseIf TypeOf goo Is GH_Brep AndAlso CType(goo, GH_Brep).BRep IsNot Nothing Then
+        If target.IsAssignableFrom(GetType(OnBrep)) Then Return New OnBrep(CType(goo, GH_Brep).BRep)
+      ElseIf TypeOf goo Is GH_Point AndAlso CType(goo, GH_Point).Point IsNot Nothing Then
+        If target.IsAssignableFrom(GetType(On3dPoint)) Then Return New On3dPoint(CType(goo, GH_Point).Point)
+      ElseIf TypeOf goo Is GH_Vector AndAlso CType(goo, GH_Vector).Value IsNot Nothing Then
+        If target.IsAssignableFrom(GetType(On3dVector)) Then Return New On3dVector(CType(goo, GH_Vector).Value)
+      ElseIf TypeOf goo Is GH_Box Then
+        If target.IsAssignableFrom(GetType(OnBrep)) Then Return CType(goo, GH_Box).BrepForm()
+        If target.IsAssignableFrom(GetType(OnBoundingBox)) Then Return CType(goo, GH_Box).Boundingbox
+      End If
+      Return Nothing
+    End Function
+
+    ''' <summary>Faces, edges, open or closed, area, volume when closed, and bounding box.</summary>
+    Public Shared Function BrepText(ByVal kind As String, ByVal b As OnBrep) As String
+      If b Is Nothing Then Return "Null " & kind.ToLowerInvariant()
+      Dim parts As New List(Of String)
+      parts.Add(String.Format("{0} face{1}", b.m_F.Count, If(b.m_F.Count = 1, "", "s")))
+      parts.Add(String.Format("{0} edge{1}", b.m_E.Count, If(b.m_E.Count = 1, "", "s")))
+      Dim closed As Boolean = False
+      Try
+        closed = b.IsSolid()
+        parts.Add(If(closed, "closed", "open"))
+      Catch ex As NotImplementedException
+      End Try
+      Try
+        parts.Add("area " & Fmt(b.Area()))
+      Catch ex As NotImplementedException
+      End Try
+      If closed Then
+        Try
+          parts.Add("volume " & Fmt(Math.Abs(b.Volume())))
+        Catch ex As NotImplementedException
+        End Try
+      End If
+      Dim text As String = String.Format("{0} ({1})", kind, String.Join(", ", parts.ToArray()))
+      Try
+        Dim bb As OnBoundingBox = b.BoundingBox()
+        text &= String.Format(" box {0} - {1}", PointText(bb.m_min), PointText(bb.m_max))
+      Catch ex As NotImplementedException
+      End Try
+      Return text
+    End Function
+
+    Private Shared Function PointText(ByVal p As IOn3dPoint) As String
+      Return String.Format("{{{0}, {1}, {2}}}", Fmt(p.x), Fmt(p.y), Fmt(p.z))
+    End Function
   End Class
 
 End Namespace
