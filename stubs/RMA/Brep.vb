@@ -56,7 +56,7 @@ Namespace RMA.OpenNURBS
       m_V = New OnArray(Of OnBrepVertex)
       For fi As Integer = 0 To m_F.Count - 1
         m_F(fi).m_brep = Me
-        For Each piece As List(Of On3dPoint) In m_F(fi).BoundaryUV()
+        For Each piece As List(Of On3dPoint) In SplitAtCorners(m_F(fi), m_F(fi).BoundaryUV())
           Dim pts As New List(Of On3dPoint)
           For Each uv As On3dPoint In piece
             pts.Add(m_F(fi).PointAt(uv.x, uv.y))
@@ -92,6 +92,60 @@ Namespace RMA.OpenNURBS
       Next
       OrientFaces()
     End Sub
+
+    ''' <summary>
+    ''' A face's boundary pieces split where they turn by more than 10 degrees in space (the rule of
+    ''' SplitKinkyFaces), so that a polygon loop meets its neighbours' separate sides; a closed piece
+    ''' with corners is started at its first corner.
+    ''' </summary>
+    Private Shared Function SplitAtCorners(ByVal f As IOnBrepFace, ByVal pieces As List(Of List(Of On3dPoint))) As List(Of List(Of On3dPoint))
+      Dim r As New List(Of List(Of On3dPoint))
+      Dim limit As Double = Math.Cos(10.0 * Math.PI / 180.0)
+      For Each piece As List(Of On3dPoint) In pieces
+        Dim pts As New List(Of On3dPoint)
+        For Each uv As On3dPoint In piece
+          pts.Add(f.PointAt(uv.x, uv.y))
+        Next
+        Dim n As Integer = pts.Count
+        Dim closed As Boolean = n > 3 AndAlso pts(0).DistanceTo(pts(n - 1)) <= 1.0E-09
+        Dim m As Integer = If(closed, n - 1, n)
+        Dim corners As New List(Of Integer)
+        For k As Integer = 0 To m - 1
+          If Not closed AndAlso (k = 0 OrElse k = m - 1) Then Continue For
+          Dim back As On3dVector = Nothing, ahead As On3dVector = Nothing
+          For st As Integer = 1 To m - 1
+            If Not closed AndAlso k - st < 0 Then Exit For
+            Dim d As On3dVector = pts(k) - pts(((k - st) Mod m + m) Mod m)
+            If d.Unitize() Then back = d : Exit For
+          Next
+          For st As Integer = 1 To m - 1
+            If Not closed AndAlso k + st > m - 1 Then Exit For
+            Dim d As On3dVector = pts((k + st) Mod m) - pts(k)
+            If d.Unitize() Then ahead = d : Exit For
+          Next
+          If back IsNot Nothing AndAlso ahead IsNot Nothing AndAlso back * ahead < limit Then corners.Add(k)
+        Next
+        If corners.Count = 0 Then r.Add(piece) : Continue For
+        Dim seq As List(Of On3dPoint) = piece
+        Dim cuts As New List(Of Integer)
+        If closed Then
+          seq = New List(Of On3dPoint)
+          For st As Integer = 0 To m
+            seq.Add(piece((corners(0) + st) Mod m))
+          Next
+          For Each c As Integer In corners
+            cuts.Add(c - corners(0))
+          Next
+          cuts.Add(m)
+        Else
+          cuts.Add(0) : cuts.AddRange(corners) : cuts.Add(n - 1)
+        End If
+        For c As Integer = 0 To cuts.Count - 2
+          r.Add(seq.GetRange(cuts(c), cuts(c + 1) - cuts(c) + 1))
+        Next
+      Next
+      Return r
+    End Function
 
     Private Function VertexAt(ByVal p As On3dPoint, ByVal tolerance As Double) As Integer
       For k As Integer = 0 To m_V.Count - 1
@@ -459,7 +513,7 @@ Namespace RMA.OpenNURBS
       Return True
     End Function
 
-    Public Shared Function InPolygon(ByVal poly As List(Of On3dPoint), ByVal u As Double, ByVal v As Double) As Boolean
+    Public Shared Function InPolygon(ByVal poly As IList(Of On3dPoint), ByVal u As Double, ByVal v As Double) As Boolean
       Dim inside As Boolean = False
       Dim n As Integer = poly.Count
       For i As Integer = 0 To n - 1
@@ -471,7 +525,7 @@ Namespace RMA.OpenNURBS
       Return inside
     End Function
 
-    Private Shared Function SignedArea(ByVal poly As List(Of On3dPoint)) As Double
+    Public Shared Function SignedArea(ByVal poly As IList(Of On3dPoint)) As Double
       Dim a As Double = 0
       For i As Integer = 0 To poly.Count - 1
         Dim p As On3dPoint = poly(i), q As On3dPoint = poly((i + 1) Mod poly.Count)

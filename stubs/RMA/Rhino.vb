@@ -149,7 +149,63 @@ Namespace RMA.Rhino
 
     ''' <summary>The edges, plus density isocurves per direction on each face when the density is above 0.</summary>
     Public Function GetWireframeCurves(ByRef curves As OnCurve()) As Integer
-      Throw New NotImplementedException()
+      curves = Nothing
+      If m_brep Is Nothing Then Return 0
+      Dim list As New List(Of OnCurve)
+      For Each e As OnBrepEdge In m_brep.m_E
+        list.Add(e.DuplicateCurve())
+      Next
+      Dim d As Integer = m_attributes.m_wire_density
+      If d > 0 Then
+        For Each f As OnBrepFace In m_brep.m_F
+          For dir As Integer = 0 To 1
+            For k As Integer = 1 To d
+              list.AddRange(IsoCurves(f, dir, f.Domain(dir).ParameterAt(k / (d + 1))))
+            Next
+          Next
+        Next
+      End If
+      If list.Count = 0 Then Return 0
+      curves = list.ToArray()
+      Return list.Count
+    End Function
+
+    ''' <summary>
+    ''' The face's isocurve at a constant parameter in one direction (u when dir is 0), through the
+    ''' surface's grid parameters in the other; on a trimmed face only the stretches inside its loops.
+    ''' </summary>
+    Private Shared Function IsoCurves(ByVal f As OnBrepFace, ByVal dir As Integer, ByVal c As Double) As List(Of OnCurve)
+      Dim s As OnSurface = f.SurfaceOf()
+      Dim grid As List(Of Double) = If(dir = 0, s.m_v, s.m_u)
+      Dim lo As Double = grid(0), hi As Double = grid(grid.Count - 1)
+      ' Where the line crosses the loops, in the running parameter.
+      Dim cuts As New List(Of Double) From {lo, hi}
+      For Each lp As List(Of On3dPoint) In f.m_loops
+        For i As Integer = 0 To lp.Count - 2
+          Dim a0 As Double = If(dir = 0, lp(i).x, lp(i).y), a1 As Double = If(dir = 0, lp(i + 1).x, lp(i + 1).y)
+          Dim b0 As Double = If(dir = 0, lp(i).y, lp(i).x), b1 As Double = If(dir = 0, lp(i + 1).y, lp(i + 1).x)
+          If (a0 - c) * (a1 - c) < 0 Then cuts.Add(b0 + (c - a0) / (a1 - a0) * (b1 - b0))
+        Next
+      Next
+      cuts.Sort()
+      Dim r As New List(Of OnCurve)
+      For i As Integer = 0 To cuts.Count - 2
+        Dim t0 As Double = Math.Max(lo, cuts(i)), t1 As Double = Math.Min(hi, cuts(i + 1))
+        If t1 - t0 <= 1.0E-12 Then Continue For
+        Dim m As Double = 0.5 * (t0 + t1)
+        If f.m_loops.Count > 0 AndAlso Not RhUtil.InLoops(If(dir = 0, New On3dPoint(c, m, 0), New On3dPoint(m, c, 0)), f.m_loops) Then Continue For
+        Dim ts As New List(Of Double) From {t0}
+        For Each t As Double In grid
+          If t > t0 AndAlso t < t1 Then ts.Add(t)
+        Next
+        ts.Add(t1)
+        Dim pts As New List(Of On3dPoint)
+        For Each t As Double In ts
+          pts.Add(If(dir = 0, s.PointAt(c, t), s.PointAt(t, c)))
+        Next
+        r.Add(New OnCurve(pts))
+      Next
+      Return r
     End Function
   End Class
 
