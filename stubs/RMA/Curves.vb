@@ -203,7 +203,89 @@ Namespace RMA.OpenNURBS
     ''' and overlaps where collinear segments share a stretch.
     ''' </summary>
     Public Function IntersectCurve(ByVal other As IOnCurve, ByVal events As ArrayOnX_EVENT, Optional ByVal tolerance As Double = 0.001) As Integer
-      Throw New NotImplementedException()
+      Dim pts As New List(Of IOnX_EVENT), laps As New List(Of IOnX_EVENT)
+      For i As Integer = 0 To m_pts.Count - 2
+        Dim a0 As On3dPoint = m_pts(i), a1 As On3dPoint = m_pts(i + 1)
+        Dim da As On3dVector = a1 - a0
+        Dim la As Double = da.Length()
+        If la <= 0 Then Continue For
+        For j As Integer = 0 To other.m_pts.Count - 2
+          Dim b0 As On3dPoint = other.m_pts(j), b1 As On3dPoint = other.m_pts(j + 1)
+          Dim db As On3dVector = b1 - b0
+          Dim lb As Double = db.Length()
+          If lb <= 0 Then Continue For
+          Dim ta As Double() = {m_t(i), m_t(i + 1)}, tb As Double() = {other.m_t(j), other.m_t(j + 1)}
+          If OnUtil.ON_CrossProduct(da, db).Length() <= 1.0E-09 * la * lb Then
+            ' Parallel: an overlap when b lies on a's line and their spans share a stretch.
+            If OnUtil.ON_CrossProduct(da, b0 - a0).Length() / la > tolerance Then Continue For
+            Dim s0 As Double = ((b0 - a0) * da) / (la * la), s1 As Double = ((b1 - a0) * da) / (la * la)
+            Dim lo As Double = Math.Max(0.0, Math.Min(s0, s1)), hi As Double = Math.Min(1.0, Math.Max(s0, s1))
+            If (hi - lo) * la < -tolerance Then Continue For
+            Dim e As New IOnX_EVENT()
+            Dim w0 As Double = ((a0 + da * lo) - b0) * db / (lb * lb), w1 As Double = ((a0 + da * hi) - b0) * db / (lb * lb)
+            e.m_a = {Lerp(ta, lo), Lerp(ta, hi)}
+            e.m_b = {Lerp(tb, w0), Lerp(tb, w1)}
+            If (hi - lo) * la > tolerance Then
+              e.m_type = IOnX_EVENT.TYPE.ccx_overlap : laps.Add(e)
+            Else
+              e.m_type = IOnX_EVENT.TYPE.ccx_point : pts.Add(e)
+            End If
+            Continue For
+          End If
+          ' Closest points of the two segments; a point event when they are within the tolerance.
+          Dim r As On3dVector = a0 - b0
+          Dim aa As Double = da * da, bb As Double = da * db, cc As Double = db * db, dd As Double = da * r, ee As Double = db * r
+          Dim den As Double = aa * cc - bb * bb
+          Dim s As Double = Math.Max(0.0, Math.Min(1.0, (bb * ee - cc * dd) / den))
+          Dim t As Double = (bb * s + ee) / cc
+          If t < 0 Then t = 0 : s = Math.Max(0.0, Math.Min(1.0, -dd / aa))
+          If t > 1 Then t = 1 : s = Math.Max(0.0, Math.Min(1.0, (bb - dd) / aa))
+          If (a0 + da * s).DistanceTo(b0 + db * t) > tolerance Then Continue For
+          Dim pe As New IOnX_EVENT()
+          pe.m_type = IOnX_EVENT.TYPE.ccx_point
+          pe.m_a = {Lerp(ta, s), 0.0}
+          pe.m_b = {Lerp(tb, t), 0.0}
+          pe.m_a(1) = pe.m_a(0) : pe.m_b(1) = pe.m_b(0)
+          pts.Add(pe)
+        Next
+      Next
+      ' Overlaps on consecutive segments that continue each other become one overlap.
+      laps.Sort(Function(x, y) x.m_a(0).CompareTo(y.m_a(0)))
+      Dim merged As New List(Of IOnX_EVENT)
+      For Each e As IOnX_EVENT In laps
+        Dim last As IOnX_EVENT = If(merged.Count > 0, merged(merged.Count - 1), Nothing)
+        If last IsNot Nothing AndAlso PointAt(last.m_a(1)).DistanceTo(PointAt(e.m_a(0))) <= tolerance AndAlso other.PointAt(last.m_b(1)).DistanceTo(other.PointAt(e.m_b(0))) <= tolerance Then
+          last.m_a(1) = e.m_a(1) : last.m_b(1) = e.m_b(1)
+        Else
+          merged.Add(e)
+        End If
+      Next
+      ' Points inside or at the ends of an overlap, and repeats of a point (at shared vertices), go.
+      Dim kept As New List(Of IOnX_EVENT)
+      For Each e As IOnX_EVENT In pts
+        Dim p As On3dPoint = PointAt(e.m_a(0))
+        Dim drop As Boolean = False
+        For Each o As IOnX_EVENT In merged
+          If e.m_a(0) >= o.m_a(0) - 1.0E-12 AndAlso e.m_a(0) <= o.m_a(1) + 1.0E-12 Then drop = True : Exit For
+          If p.DistanceTo(PointAt(o.m_a(0))) <= tolerance OrElse p.DistanceTo(PointAt(o.m_a(1))) <= tolerance Then drop = True : Exit For
+        Next
+        For Each o As IOnX_EVENT In kept
+          If drop Then Exit For
+          If p.DistanceTo(PointAt(o.m_a(0))) <= tolerance Then drop = True
+        Next
+        If Not drop Then kept.Add(e)
+      Next
+      kept.AddRange(merged)
+      kept.Sort(Function(x, y) x.m_a(0).CompareTo(y.m_a(0)))
+      events.AddRange(kept)
+      Return kept.Count
+    End Function
+
+    ''' <summary>The parameter at a normalised position of a segment's span, exact at its ends.</summary>
+    Private Shared Function Lerp(ByVal span As Double(), ByVal s As Double) As Double
+      If s <= 0 Then Return span(0)
+      If s >= 1 Then Return span(1)
+      Return span(0) + s * (span(1) - span(0))
     End Function
 
     Public Overrides Function ToString() As String
