@@ -245,6 +245,7 @@ Public Class SurfaceJobTests
     Near(10 * Math.PI, b.Volume(), 0.2)
     b = BrepOut(Solver.Run(New Component_PipeSurface(), line, 1.0, 2))
     BoxIs(b, P(-1, -1, -1), P(11, 1, 1))
+    Assert.True(b.IsSolid())
     Dim c As GH_Component = Solver.Run(New Component_PipeSurface(), line, 0.0, 1)
     Assert.Empty(Out(c))
     Assert.Equal("Invalid radius value", Errors(c))

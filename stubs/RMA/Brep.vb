@@ -47,13 +47,15 @@ Namespace RMA.OpenNURBS
 
     ''' <summary>
     ''' Rebuilds edges, trims and vertices from the faces: each face's boundary (its iso-edges, or
-    ''' its loops) becomes edges, and edges that coincide within the tolerance are merged into one
-    ''' edge with two trims. Faces that share edges are then turned to agree with the first of them.
+    ''' its loops) becomes edges, split where another boundary ends on it, and edges that coincide
+    ''' within the tolerance are merged into one edge with two trims. Faces that share edges are
+    ''' then turned to agree with the first of them.
     ''' </summary>
     Public Sub RebuildTopology(Optional ByVal tolerance As Double = 0.01)
       m_E = New OnArray(Of OnBrepEdge)
       m_T = New OnArray(Of OnBrepTrim)
       m_V = New OnArray(Of OnBrepVertex)
+      Dim faceOf As New List(Of Integer), uvs As New List(Of List(Of On3dPoint)), xyz As New List(Of List(Of On3dPoint))
       For fi As Integer = 0 To m_F.Count - 1
         m_F(fi).m_brep = Me
         For Each piece As List(Of On3dPoint) In SplitAtCorners(m_F(fi), m_F(fi).BoundaryUV())
@@ -61,30 +63,33 @@ Namespace RMA.OpenNURBS
           For Each uv As On3dPoint In piece
             pts.Add(m_F(fi).PointAt(uv.x, uv.y))
           Next
-          Dim len As Double = 0
-          For k As Integer = 0 To pts.Count - 2
-            len += pts(k).DistanceTo(pts(k + 1))
-          Next
+          Dim len As Double
+          Call New OnCurve(pts).GetLength(len)
           If len <= tolerance Then Continue For
-          Dim trim As New OnBrepTrim()
-          trim.m_fi = fi : trim.m_brep = Me : trim.m_uv = piece
-          Dim ei As Integer = -1
-          For k As Integer = 0 To m_E.Count - 1
-            If m_E(k).m_ti.Count < 2 AndAlso Coincide(pts, m_E(k).m_pts, tolerance) Then ei = k : Exit For
-          Next
-          If ei < 0 Then
-            Dim e As New OnBrepEdge()
-            e.SetPoints(pts)
-            e.m_c3i = m_E.Count
-            m_E.Add(e)
-            ei = m_E.Count - 1
-          Else
-            trim.m_bRev3d = Not SameDirection(pts, m_E(ei))
-          End If
-          trim.m_ei = ei
-          m_E(ei).m_ti.Add(m_T.Count)
-          m_T.Add(trim)
+          faceOf.Add(fi) : uvs.Add(piece) : xyz.Add(pts)
         Next
+      Next
+      SplitAtEnds(faceOf, uvs, xyz, tolerance)
+      For p As Integer = 0 To xyz.Count - 1
+        Dim pts As List(Of On3dPoint) = xyz(p)
+        Dim trim As New OnBrepTrim()
+        trim.m_fi = faceOf(p) : trim.m_brep = Me : trim.m_uv = uvs(p)
+        Dim ei As Integer = -1
+        For k As Integer = 0 To m_E.Count - 1
+          If m_E(k).m_ti.Count < 2 AndAlso Coincide(pts, m_E(k).m_pts, tolerance) Then ei = k : Exit For
+        Next
+        If ei < 0 Then
+          Dim e As New OnBrepEdge()
+          e.SetPoints(pts)
+          e.m_c3i = m_E.Count
+          m_E.Add(e)
+          ei = m_E.Count - 1
+        Else
+          trim.m_bRev3d = Not SameDirection(pts, m_E(ei))
+        End If
+        trim.m_ei = ei
+        m_E(ei).m_ti.Add(m_T.Count)
+        m_T.Add(trim)
       Next
       For Each e As OnBrepEdge In m_E
         e.m_vi(0) = VertexAt(e.PointAtStart(), tolerance)
@@ -92,6 +97,70 @@ Namespace RMA.OpenNURBS
       Next
       OrientFaces()
     End Sub
+
+    ''' <summary>
+    ''' Splits each boundary piece where another piece starts or ends inside it, so that a whole
+    ''' edge of one face can meet the parts of another's (a circle meeting two half circles).
+    ''' </summary>
+    Private Shared Sub SplitAtEnds(ByVal faceOf As List(Of Integer), ByVal uvs As List(Of List(Of On3dPoint)), ByVal xyz As List(Of List(Of On3dPoint)), ByVal tolerance As Double)
+      Dim ends As New List(Of On3dPoint)
+      For Each pts As List(Of On3dPoint) In xyz
+        ends.Add(pts(0)) : ends.Add(pts(pts.Count - 1))
+      Next
+      For p As Integer = xyz.Count - 1 To 0 Step -1
+        Dim pts As List(Of On3dPoint) = xyz(p), uv As List(Of On3dPoint) = uvs(p)
+        Dim closed As Boolean = pts(0).DistanceTo(pts(pts.Count - 1)) <= tolerance
+        ' Cuts as (segment index + fraction) along the piece, away from an open piece's own ends.
+        Dim cuts As New List(Of Double)
+        For Each q As On3dPoint In ends
+          If Not closed AndAlso (q.DistanceTo(pts(0)) <= tolerance OrElse q.DistanceTo(pts(pts.Count - 1)) <= tolerance) Then Continue For
+          For k As Integer = 0 To pts.Count - 2
+            Dim ab As On3dVector = pts(k + 1) - pts(k)
+            Dim l2 As Double = ab * ab
+            If l2 = 0 Then Continue For
+            Dim s As Double = Math.Max(0.0, Math.Min(1.0, ((q - pts(k)) * ab) / l2))
+            If (pts(k) + ab * s).DistanceTo(q) > tolerance Then Continue For
+            Dim at As Double = k + s
+            If Not cuts.Exists(Function(c) Math.Abs(c - at) < 1.0E-09) Then cuts.Add(at)
+            Exit For
+          Next
+        Next
+        If cuts.Count = 0 OrElse (closed AndAlso cuts.Count = 1) Then Continue For
+        cuts.Sort()
+        Dim parts As New List(Of List(Of On3dPoint)), partsUV As New List(Of List(Of On3dPoint))
+        Dim bounds As New List(Of Double)(cuts)
+        If Not closed Then bounds.Insert(0, 0) : bounds.Add(pts.Count - 1)
+        If closed Then bounds.Add(cuts(0) + pts.Count - 1)
+        For c As Integer = 0 To bounds.Count - 2
+          parts.Add(Stretch(pts, bounds(c), bounds(c + 1)))
+          partsUV.Add(Stretch(uv, bounds(c), bounds(c + 1)))
+        Next
+        xyz.RemoveAt(p) : uvs.RemoveAt(p)
+        Dim fi As Integer = faceOf(p)
+        faceOf.RemoveAt(p)
+        xyz.InsertRange(p, parts) : uvs.InsertRange(p, partsUV)
+        For c As Integer = 1 To parts.Count
+          faceOf.Insert(p, fi)
+        Next
+      Next
+    End Sub
+
+    ''' <summary>The part of a polyline between two positions (segment index + fraction); past the end it wraps, for closed ones.</summary>
+    Private Shared Function Stretch(ByVal pts As List(Of On3dPoint), ByVal a As Double, ByVal b As Double) As List(Of On3dPoint)
+      Dim n As Integer = pts.Count - 1
+      Dim at As Func(Of Double, On3dPoint) = Function(x As Double)
+                                               Dim w As Double = If(x > n, x - n, x)
+                                               Dim k As Integer = Math.Min(CInt(Math.Floor(w)), n - 1)
+                                               Return pts(k) + (pts(k + 1) - pts(k)) * (w - k)
+                                             End Function
+      Dim r As New List(Of On3dPoint)
+      r.Add(at(a))
+      For k As Integer = CInt(Math.Floor(a)) + 1 To CInt(Math.Ceiling(b)) - 1
+        r.Add(New On3dPoint(pts(If(k > n, k - n, k))))
+      Next
+      r.Add(at(b))
+      Return r
+    End Function
 
     ''' <summary>
     ''' A face's boundary pieces split where they turn by more than 10 degrees in space (the rule of
