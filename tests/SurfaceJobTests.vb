@@ -308,10 +308,10 @@ Public Class SurfaceJobTests
 
   <Fact>
   Public Sub Loft_AdjustSeams_ReversesAndRotatesSections()
-    ' The second circle runs the other way and starts half a turn round: adjusted, the loft is an untwisted frustum.
+    ' The second circle runs the other way and starts a quarter turn round: adjusted, the loft is an untwisted frustum.
     Dim top As OnCurve = Circle(0, 0, 10, 3)
     top.Reverse()
-    top.ChangeClosedCurveSeam(top.Domain().ParameterAt(0.5))
+    top.ChangeClosedCurveSeam(top.Domain().ParameterAt(0.25))
     Dim opt As New GH_LoftOptions()
     opt.AdjustSeams = True
     Dim frustum As Double = Math.PI * 8 * Math.Sqrt(104)

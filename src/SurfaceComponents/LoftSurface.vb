@@ -98,6 +98,7 @@ Namespace SurfaceComponents
             ' section runs against its neighbour and is reversed.
             If v0.DistanceTo(v1) > Math.Sqrt(2.0#) Then
               lcrv.Reverse()
+              Call lcrv.GetClosestPoint(pt0, t0)
             End If
             Dim d1, d2 As Double
             d1 = lcrv.PointAtStart.DistanceTo(lcrv.PointAt(t0))
@@ -234,6 +235,7 @@ Namespace SurfaceComponents
             v1 = lcrv.TangentAt(t0)
             If v0.DistanceTo(v1) > Math.Sqrt(2.0#) Then
               lcrv.Reverse()
+              Call lcrv.GetClosestPoint(pt0, t0)
             End If
             Dim d1, d2 As Double
             d1 = lcrv.PointAtStart.DistanceTo(lcrv.PointAt(t0))
@@ -374,6 +376,7 @@ Namespace SurfaceComponents
             v1 = lcrv.TangentAt(t0)
             If v0.DistanceTo(v1) > Math.Sqrt(2.0#) Then
               lcrv.Reverse()
+              Call lcrv.GetClosestPoint(pt0, t0)
             End If
             Dim d1, d2 As Double
             d1 = lcrv.PointAtStart.DistanceTo(lcrv.PointAt(t0))
