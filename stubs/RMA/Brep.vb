@@ -344,11 +344,17 @@ Namespace RMA.OpenNURBS
       Return r
     End Function
 
+    ''' <summary>Adds a copy of a face of this brep or another: its surface, loops and reversal.</summary>
+    Friend Function AddFaceCopy(ByVal f As IOnBrepFace) As OnBrepFace
+      Dim c As OnBrepFace = NewFace(AddSurface(f.SurfaceOf().DuplicateSurface()), CopyLoops(f.m_loops))
+      c.m_bRev = f.m_bRev
+      Return c
+    End Function
+
     ''' <summary>A brep of one face: a copy of its surface, loops and reversal.</summary>
     Public Function DuplicateFace(ByVal face_index As Integer, ByVal bDuplicateMeshes As Boolean) As OnBrep
-      Dim f As OnBrepFace = m_F(face_index)
       Dim b As New OnBrep()
-      b.NewFace(b.AddSurface(m_S(f.m_si).DuplicateSurface()), CopyLoops(f.m_loops)).m_bRev = f.m_bRev
+      b.AddFaceCopy(m_F(face_index))
       b.RebuildTopology()
       Return b
     End Function

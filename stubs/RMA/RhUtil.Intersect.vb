@@ -250,13 +250,7 @@ Namespace RMA.Rhino
     Private Shared Function RegionPaths(ByVal brep As IOnBrep, ByVal plane As IOnPlane) As PathsD
       Dim all As New PathsD()
       For Each f As OnBrepFace In brep.m_F
-        Dim loops As List(Of List(Of On3dPoint)) = f.m_loops
-        If loops.Count = 0 Then
-          Dim du As OnInterval = f.Domain(0), dv As OnInterval = f.Domain(1)
-          loops = New List(Of List(Of On3dPoint)) From {New List(Of On3dPoint) From {
-            New On3dPoint(du.Min(), dv.Min(), 0), New On3dPoint(du.Max(), dv.Min(), 0),
-            New On3dPoint(du.Max(), dv.Max(), 0), New On3dPoint(du.Min(), dv.Max(), 0)}}
-        End If
+        Dim loops As List(Of List(Of On3dPoint)) = FaceLoops(f)
         Dim outer As New PathsD(), holes As New PathsD()
         For li As Integer = 0 To loops.Count - 1
           Dim path As New PathD()

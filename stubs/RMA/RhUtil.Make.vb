@@ -410,7 +410,7 @@ Namespace RMA.Rhino
         For Each r As Integer In roots
           Dim part As New OnBrep()
           For i As Integer = 0 To all.m_F.Count - 1
-            If Root(group, i) = r Then CopyFace(all, all.m_F(i), part)
+            If Root(group, i) = r Then part.AddFaceCopy(all.m_F(i))
           Next
           part.RebuildTopology(tolerance)
           result.Add(part)
@@ -502,26 +502,13 @@ Namespace RMA.Rhino
       For Each b As IOnBrep In breps
         If b Is Nothing Then Continue For
         For Each f As OnBrepFace In b.m_F
-          CopyFace(b, f, all)
+          all.AddFaceCopy(f)
         Next
       Next
       If all.m_F.Count = 0 Then Return Nothing
       all.RebuildTopology(tolerance)
       Return all
     End Function
-
-    Private Shared Sub CopyFace(ByVal src As IOnBrep, ByVal f As IOnBrepFace, ByVal dst As IOnBrep)
-      Dim loops As New List(Of List(Of On3dPoint))
-      For Each lp As List(Of On3dPoint) In f.m_loops
-        Dim c As New List(Of On3dPoint)
-        For Each p As On3dPoint In lp
-          c.Add(New On3dPoint(p))
-        Next
-        loops.Add(c)
-      Next
-      Dim nf As OnBrepFace = dst.NewFace(dst.AddSurface(src.m_S(f.m_si).DuplicateSurface()), loops)
-      nf.m_bRev = f.m_bRev
-    End Sub
 
     Private Shared Function Root(ByVal group As Integer(), ByVal i As Integer) As Integer
       While group(i) <> i
@@ -531,89 +518,12 @@ Namespace RMA.Rhino
     End Function
 
     ''' <summary>
-    ''' When the brep is closed, turns each face so that its normal points out of the solid: a ray
-    ''' from just off the face along its normal side must cross the faces an even number of times.
+    ''' When the brep is closed and its faces (which the topology already turns to agree) point
+    ''' into the solid, turns them all to point out.
     ''' </summary>
     Friend Shared Sub OrientOutward(ByVal b As IOnBrep)
-      If b.m_F.Count = 0 OrElse b.m_E.Count = 0 Then Return
-      For Each e As OnBrepEdge In b.m_E
-        If e.m_ti.Count <> 2 Then Return
-      Next
-      Dim size As Double = Math.Max(b.BoundingBox().Diagonal().Length(), 1.0E-09)
-      Dim dir As New On3dVector(0.5377, 0.3104, 0.7841)
-      dir.Unitize()
-      For Each f As OnBrepFace In b.m_F
-        Dim u, v As Double
-        If Not InteriorUV(f, u, v) Then Continue For
-        Dim n As On3dVector = f.NormalAt(u, v)
-        If f.m_bRev Then n = -n
-        Dim start As On3dPoint = f.PointAt(u, v) + n * (size * 0.000001)
-        If RayCrossings(b, start, dir) Mod 2 = 1 Then f.m_bRev = Not f.m_bRev
-      Next
+      If b.SolidOrientation() = -1 Then b.Flip()
     End Sub
-
-    ''' <summary>How many times the ray from the point crosses the brep's faces (inside their loops).</summary>
-    Friend Shared Function RayCrossings(ByVal b As IOnBrep, ByVal p As On3dPoint, ByVal dir As On3dVector) As Integer
-      Dim count As Integer = 0
-      For Each f As OnBrepFace In b.m_F
-        Dim s As OnSurface = f.SurfaceOf()
-        For i As Integer = 0 To s.PointCount(0) - 2
-          For j As Integer = 0 To s.PointCount(1) - 2
-            For tri As Integer = 0 To 1
-              Dim a As On3dPoint = s.m_grid(i, j)
-              Dim bb As On3dPoint = If(tri = 0, s.m_grid(i + 1, j), s.m_grid(i + 1, j + 1))
-              Dim c As On3dPoint = If(tri = 0, s.m_grid(i + 1, j + 1), s.m_grid(i, j + 1))
-              Dim hit As On3dPoint = RayTriangle(p, dir, a, bb, c)
-              If hit Is Nothing Then Continue For
-              If f.m_loops.Count > 0 Then
-                Dim hu, hv As Double
-                s.GetClosestPoint(hit, hu, hv)
-                If Not InLoops(New On3dPoint(hu, hv, 0), f.m_loops) Then Continue For
-              End If
-              count += 1
-            Next
-          Next
-        Next
-      Next
-      Return count
-    End Function
-
-    Private Shared Function RayTriangle(ByVal p As On3dPoint, ByVal d As On3dVector, ByVal a As On3dPoint, ByVal b As On3dPoint, ByVal c As On3dPoint) As On3dPoint
-      Dim e1 As On3dVector = b - a, e2 As On3dVector = c - a
-      Dim h As On3dVector = OnUtil.ON_CrossProduct(d, e2)
-      Dim det As Double = e1 * h
-      If Math.Abs(det) < 1.0E-15 Then Return Nothing
-      Dim s As On3dVector = p - a
-      Dim u As Double = (s * h) / det
-      If u < 0 OrElse u > 1 Then Return Nothing
-      Dim q As On3dVector = OnUtil.ON_CrossProduct(s, e1)
-      Dim v As Double = (d * q) / det
-      If v < 0 OrElse u + v > 1 Then Return Nothing
-      Dim t As Double = (e2 * q) / det
-      If t <= 0 Then Return Nothing
-      Return p + d * t
-    End Function
-
-    ''' <summary>A UV point inside the face: the domain's middle, or inside its loops.</summary>
-    Friend Shared Function InteriorUV(ByVal f As IOnBrepFace, ByRef u As Double, ByRef v As Double) As Boolean
-      Dim du As OnInterval = f.Domain(0), dv As OnInterval = f.Domain(1)
-      If f.m_loops.Count = 0 Then
-        u = du.ParameterAt(0.5) : v = dv.ParameterAt(0.5)
-        Return True
-      End If
-      Dim bb As New OnBoundingBox(f.m_loops(0))
-      For k As Integer = 1 To 15
-        For m As Integer = 1 To 15
-          Dim a As Integer = If(k Mod 2 = 0, 8 - k \ 2, 8 + k \ 2), c As Integer = If(m Mod 2 = 0, 8 - m \ 2, 8 + m \ 2)
-          Dim q As New On3dPoint(bb.m_min.x + (bb.m_max.x - bb.m_min.x) * (a - 0.5) / 15, bb.m_min.y + (bb.m_max.y - bb.m_min.y) * (c - 0.5) / 15, 0)
-          If InLoops(q, f.m_loops) Then
-            u = q.x : v = q.y
-            Return True
-          End If
-        Next
-      Next
-      Return False
-    End Function
 
     ''' <summary>The face's UV loops; for an untrimmed face, its domain's rectangle.</summary>
     Friend Shared Function FaceLoops(ByVal f As IOnBrepFace) As List(Of List(Of On3dPoint))
@@ -623,15 +533,6 @@ Namespace RMA.Rhino
         New On3dPoint(du.Min(), dv.Min(), 0), New On3dPoint(du.Max(), dv.Min(), 0),
         New On3dPoint(du.Max(), dv.Max(), 0), New On3dPoint(du.Min(), dv.Max(), 0), New On3dPoint(du.Min(), dv.Min(), 0)}
       Return New List(Of List(Of On3dPoint)) From {r}
-    End Function
-
-    ''' <summary>Inside the loops by the even-odd rule (inside the outer loop, outside its holes).</summary>
-    Friend Shared Function InLoops(ByVal p As On3dPoint, ByVal loops As List(Of List(Of On3dPoint))) As Boolean
-      Dim inside As Boolean = False
-      For Each lp As List(Of On3dPoint) In loops
-        If IOnBrepFace.InPolygon(lp, p.x, p.y) Then inside = Not inside
-      Next
-      Return inside
     End Function
 
     ''' <summary>Points in a plane's coordinates (z = 0).</summary>

@@ -193,7 +193,7 @@ Namespace RMA.Rhino
         Dim t0 As Double = Math.Max(lo, cuts(i)), t1 As Double = Math.Min(hi, cuts(i + 1))
         If t1 - t0 <= 1.0E-12 Then Continue For
         Dim m As Double = 0.5 * (t0 + t1)
-        If f.m_loops.Count > 0 AndAlso Not RhUtil.InLoops(If(dir = 0, New On3dPoint(c, m, 0), New On3dPoint(m, c, 0)), f.m_loops) Then Continue For
+        If f.m_loops.Count > 0 AndAlso Not If(dir = 0, f.ContainsUV(c, m), f.ContainsUV(m, c)) Then Continue For
         Dim ts As New List(Of Double) From {t0}
         For Each t As Double In grid
           If t > t0 AndAlso t < t1 Then ts.Add(t)
