@@ -89,36 +89,17 @@ Namespace RMA.Rhino
       segs.Add(s)
     End Sub
 
-    ''' <summary>Chains segments whose ends meet within the tolerance into polylines; collinear inner points are dropped.</summary>
+    ''' <summary>Chains segments whose ends meet within the tolerance into polylines (as RhinoMergeCurves does); collinear inner points are dropped.</summary>
     Private Shared Function ChainSegments(ByVal segs As List(Of On3dPoint()), ByVal tolerance As Double) As List(Of OnCurve)
       Dim result As New List(Of OnCurve)
-      Dim used(segs.Count - 1) As Boolean
-      For start As Integer = 0 To segs.Count - 1
-        If used(start) Then Continue For
-        used(start) = True
-        Dim chain As New List(Of On3dPoint)({segs(start)(0), segs(start)(1)})
-        For pass As Integer = 0 To 1
-          Dim grown As Boolean = True
-          While grown
-            grown = False
-            Dim tail As On3dPoint = chain(chain.Count - 1)
-            If chain.Count > 2 AndAlso tail.DistanceTo(chain(0)) <= tolerance Then Exit While
-            For k As Integer = 0 To segs.Count - 1
-              If used(k) Then Continue For
-              Dim nxt As On3dPoint = Nothing
-              If segs(k)(0).DistanceTo(tail) <= tolerance Then nxt = segs(k)(1)
-              If nxt Is Nothing AndAlso segs(k)(1).DistanceTo(tail) <= tolerance Then nxt = segs(k)(0)
-              If nxt Is Nothing Then Continue For
-              used(k) = True
-              chain.Add(nxt)
-              grown = True
-              Exit For
-            Next
-          End While
-          chain.Reverse()
-        Next
-        If chain.Count > 3 AndAlso chain(chain.Count - 1).DistanceTo(chain(0)) <= tolerance Then chain(chain.Count - 1) = New On3dPoint(chain(0))
-        result.Add(New OnCurve(DropCollinear(chain)))
+      Dim pieces As New List(Of IOnCurve)
+      For Each sg As On3dPoint() In segs
+        pieces.Add(New OnLineCurve(sg(0), sg(1)))
+      Next
+      Dim chains As OnCurve() = Nothing
+      If Not RhinoMergeCurves(pieces.ToArray(), chains, tolerance) Then Return result
+      For Each c As OnCurve In chains
+        result.Add(New OnCurve(DropCollinear(c.m_pts)))
       Next
       Return result
     End Function
