@@ -308,27 +308,9 @@ Namespace RMA.OpenNURBS
     ''' <summary>Ruled between two curves, both resampled at the union of their normalised breaks; 1 on success.</summary>
     Public Function CreateRuledSurface(ByVal curveA As IOnCurve, ByVal curveB As IOnCurve) As Integer
       If curveA Is Nothing OrElse curveB Is Nothing OrElse curveA.m_pts.Count < 2 OrElse curveB.m_pts.Count < 2 Then Return 0
-      Dim da As OnInterval = curveA.Domain(), db As OnInterval = curveB.Domain()
-      Dim ns As New List(Of Double)
-      For Each t As Double In curveA.m_t
-        ns.Add(da.NormalizedParameterAt(t))
-      Next
-      For Each t As Double In curveB.m_t
-        ns.Add(db.NormalizedParameterAt(t))
-      Next
-      ns.Sort()
-      Dim us As New List(Of Double)
-      For Each s As Double In ns
-        s = Math.Max(0.0, Math.Min(1.0, s))
-        If us.Count = 0 OrElse s - us(us.Count - 1) > 1.0E-09 Then us.Add(s)
-      Next
-      If us.Count < 2 Then Return 0
-      Dim grid(us.Count - 1, 1) As On3dPoint
-      For i As Integer = 0 To us.Count - 1
-        grid(i, 0) = curveA.PointAt(da.ParameterAt(us(i)))
-        grid(i, 1) = curveB.PointAt(db.ParameterAt(us(i)))
-      Next
-      SetGrid(grid, da, New OnInterval(0, 1))
+      Dim us As List(Of Double) = RMA.Rhino.RhUtil.UnionParams({curveA, curveB})
+      Dim rows As New List(Of List(Of On3dPoint)) From {RMA.Rhino.RhUtil.SampleAt(curveA, us), RMA.Rhino.RhUtil.SampleAt(curveB, us)}
+      SetGrid(RMA.Rhino.RhUtil.GridOf(rows), curveA.Domain(), New OnInterval(0, 1))
       Return 1
     End Function
   End Class
