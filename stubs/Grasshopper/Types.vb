@@ -917,29 +917,12 @@ Namespace Grasshopper.Kernel.Types
       Dim parts As New List(Of String)
       parts.Add(String.Format("{0} face{1}", b.m_F.Count, If(b.m_F.Count = 1, "", "s")))
       parts.Add(String.Format("{0} edge{1}", b.m_E.Count, If(b.m_E.Count = 1, "", "s")))
-      Dim closed As Boolean = False
-      Try
-        closed = b.IsSolid()
-        parts.Add(If(closed, "closed", "open"))
-      Catch ex As NotImplementedException
-      End Try
-      Try
-        parts.Add("area " & Fmt(b.Area()))
-      Catch ex As NotImplementedException
-      End Try
-      If closed Then
-        Try
-          parts.Add("volume " & Fmt(Math.Abs(b.Volume())))
-        Catch ex As NotImplementedException
-        End Try
-      End If
-      Dim text As String = String.Format("{0} ({1})", kind, String.Join(", ", parts.ToArray()))
-      Try
-        Dim bb As OnBoundingBox = b.BoundingBox()
-        text &= String.Format(" box {0} - {1}", PointText(bb.m_min), PointText(bb.m_max))
-      Catch ex As NotImplementedException
-      End Try
-      Return text
+      Dim closed As Boolean = b.IsSolid()
+      parts.Add(If(closed, "closed", "open"))
+      parts.Add("area " & Fmt(b.Area()))
+      If closed Then parts.Add("volume " & Fmt(b.Volume()))
+      Dim bb As OnBoundingBox = b.BoundingBox()
+      Return String.Format("{0} ({1}) box {2} - {3}", kind, String.Join(", ", parts.ToArray()), PointText(bb.m_min), PointText(bb.m_max))
     End Function
 
     Private Shared Function PointText(ByVal p As IOn3dPoint) As String

@@ -518,13 +518,6 @@ Namespace RMA.OpenNURBS
       Next
       Return bb
     End Function
-
-    Public Overrides Function ToString() As String
-      Dim closed As Boolean = IsSolid()
-      Dim text As String = String.Format("Brep ({0} faces, {1} edges, {2}, area {3}", m_F.Count, m_E.Count, If(closed, "closed", "open"), IOn3dPoint.Fmt(Area()))
-      If closed Then text &= ", volume " & IOn3dPoint.Fmt(Volume())
-      Return text & ") box " & BoundingBox().ToString()
-    End Function
   End Class
 
   Public Class OnBrep
