@@ -242,11 +242,7 @@ Module Program
 
   Private Function ItemText(ByVal goo As IGH_Goo) As String
     If goo Is Nothing Then Return "Null"
-    Try
-      Return goo.ToString()
-    Catch ex As Exception
-      Return goo.TypeName & " (" & ex.Message & ")"
-    End Try
+    Return goo.ToString()
   End Function
 
   Private Function Count(ByVal n As Integer) As String

@@ -8,10 +8,7 @@ Public Class IntersectJobTests
 
 #Region "Inputs and outputs"
   Private Shared Function Box(ByVal x0 As Double, ByVal y0 As Double, ByVal z0 As Double, ByVal x1 As Double, ByVal y1 As Double, ByVal z1 As Double) As GH_Box
-    Dim b As New GH_Box()
-    b.Plane = New OnPlane()
-    b.X = New OnInterval(x0, x1) : b.Y = New OnInterval(y0, y1) : b.Z = New OnInterval(z0, z1)
-    Return b
+    Return New GH_Box(New On3dPoint(x0, y0, z0), New On3dPoint(x1, y1, z1))
   End Function
 
   ''' <summary>A closed square polyline in the world XY plane, counter-clockwise.</summary>

@@ -61,12 +61,6 @@ Namespace Grasshopper.Kernel
       End Get
     End Property
 
-    Public ReadOnly Property Icon_24x24() As Bitmap
-      Get
-        Return Internal_Icon_24x24
-      End Get
-    End Property
-
     Public Overridable Sub ExpireSolution(ByVal recompute As Boolean)
     End Sub
 

@@ -55,25 +55,21 @@ Namespace RMA.OpenNURBS
       m_E = New OnArray(Of OnBrepEdge)
       m_T = New OnArray(Of OnBrepTrim)
       m_V = New OnArray(Of OnBrepVertex)
-      Dim faceOf As New List(Of Integer), uvs As New List(Of List(Of On3dPoint)), xyz As New List(Of List(Of On3dPoint))
+      Dim faceOf As New List(Of Integer), xyz As New List(Of List(Of On3dPoint))
       For fi As Integer = 0 To m_F.Count - 1
         m_F(fi).m_brep = Me
-        For Each piece As List(Of On3dPoint) In SplitAtCorners(m_F(fi), m_F(fi).BoundaryUV())
-          Dim pts As New List(Of On3dPoint)
-          For Each uv As On3dPoint In piece
-            pts.Add(m_F(fi).PointAt(uv.x, uv.y))
-          Next
+        For Each pts As List(Of On3dPoint) In SplitAtCorners(m_F(fi), m_F(fi).BoundaryUV())
           Dim len As Double
           Call New OnCurve(pts).GetLength(len)
           If len <= tolerance Then Continue For
-          faceOf.Add(fi) : uvs.Add(piece) : xyz.Add(pts)
+          faceOf.Add(fi) : xyz.Add(pts)
         Next
       Next
-      SplitAtEnds(faceOf, uvs, xyz, tolerance)
+      SplitAtEnds(faceOf, xyz, tolerance)
       For p As Integer = 0 To xyz.Count - 1
         Dim pts As List(Of On3dPoint) = xyz(p)
         Dim trim As New OnBrepTrim()
-        trim.m_fi = faceOf(p) : trim.m_brep = Me : trim.m_uv = uvs(p)
+        trim.m_fi = faceOf(p) : trim.m_brep = Me
         Dim ei As Integer = -1
         For k As Integer = 0 To m_E.Count - 1
           If m_E(k).m_ti.Count < 2 AndAlso Coincide(pts, m_E(k).m_pts, tolerance) Then ei = k : Exit For
@@ -87,13 +83,12 @@ Namespace RMA.OpenNURBS
         Else
           trim.m_bRev3d = Not SameDirection(pts, m_E(ei))
         End If
-        trim.m_ei = ei
         m_E(ei).m_ti.Add(m_T.Count)
         m_T.Add(trim)
       Next
       For Each e As OnBrepEdge In m_E
-        e.m_vi(0) = VertexAt(e.PointAtStart(), tolerance)
-        e.m_vi(1) = VertexAt(e.PointAtEnd(), tolerance)
+        AddVertex(e.PointAtStart(), tolerance)
+        AddVertex(e.PointAtEnd(), tolerance)
       Next
       OrientFaces()
     End Sub
@@ -102,13 +97,13 @@ Namespace RMA.OpenNURBS
     ''' Splits each boundary piece where another piece starts or ends inside it, so that a whole
     ''' edge of one face can meet the parts of another's (a circle meeting two half circles).
     ''' </summary>
-    Private Shared Sub SplitAtEnds(ByVal faceOf As List(Of Integer), ByVal uvs As List(Of List(Of On3dPoint)), ByVal xyz As List(Of List(Of On3dPoint)), ByVal tolerance As Double)
+    Private Shared Sub SplitAtEnds(ByVal faceOf As List(Of Integer), ByVal xyz As List(Of List(Of On3dPoint)), ByVal tolerance As Double)
       Dim ends As New List(Of On3dPoint)
       For Each pts As List(Of On3dPoint) In xyz
         ends.Add(pts(0)) : ends.Add(pts(pts.Count - 1))
       Next
       For p As Integer = xyz.Count - 1 To 0 Step -1
-        Dim pts As List(Of On3dPoint) = xyz(p), uv As List(Of On3dPoint) = uvs(p)
+        Dim pts As List(Of On3dPoint) = xyz(p)
         Dim closed As Boolean = pts(0).DistanceTo(pts(pts.Count - 1)) <= tolerance
         ' Cuts as (segment index + fraction) along the piece, away from an open piece's own ends.
         Dim cuts As New List(Of Double)
@@ -127,18 +122,17 @@ Namespace RMA.OpenNURBS
         Next
         If cuts.Count = 0 OrElse (closed AndAlso cuts.Count = 1) Then Continue For
         cuts.Sort()
-        Dim parts As New List(Of List(Of On3dPoint)), partsUV As New List(Of List(Of On3dPoint))
+        Dim parts As New List(Of List(Of On3dPoint))
         Dim bounds As New List(Of Double)(cuts)
         If Not closed Then bounds.Insert(0, 0) : bounds.Add(pts.Count - 1)
         If closed Then bounds.Add(cuts(0) + pts.Count - 1)
         For c As Integer = 0 To bounds.Count - 2
           parts.Add(Stretch(pts, bounds(c), bounds(c + 1)))
-          partsUV.Add(Stretch(uv, bounds(c), bounds(c + 1)))
         Next
-        xyz.RemoveAt(p) : uvs.RemoveAt(p)
+        xyz.RemoveAt(p)
         Dim fi As Integer = faceOf(p)
         faceOf.RemoveAt(p)
-        xyz.InsertRange(p, parts) : uvs.InsertRange(p, partsUV)
+        xyz.InsertRange(p, parts)
         For c As Integer = 1 To parts.Count
           faceOf.Insert(p, fi)
         Next
@@ -163,9 +157,9 @@ Namespace RMA.OpenNURBS
     End Function
 
     ''' <summary>
-    ''' A face's boundary pieces split where they turn by more than 10 degrees in space (the rule of
-    ''' SplitKinkyFaces), so that a polygon loop meets its neighbours' separate sides; a closed piece
-    ''' with corners is started at its first corner.
+    ''' A face's boundary pieces, as polylines in space, split where they turn by more than 10
+    ''' degrees (the rule of SplitKinkyFaces), so that a polygon loop meets its neighbours' separate
+    ''' sides; a closed piece with corners is started at its first corner.
     ''' </summary>
     Private Shared Function SplitAtCorners(ByVal f As IOnBrepFace, ByVal pieces As List(Of List(Of On3dPoint))) As List(Of List(Of On3dPoint))
       Dim r As New List(Of List(Of On3dPoint))
@@ -194,13 +188,13 @@ Namespace RMA.OpenNURBS
           Next
           If back IsNot Nothing AndAlso ahead IsNot Nothing AndAlso back * ahead < limit Then corners.Add(k)
         Next
-        If corners.Count = 0 Then r.Add(piece) : Continue For
-        Dim seq As List(Of On3dPoint) = piece
+        If corners.Count = 0 Then r.Add(pts) : Continue For
+        Dim seq As List(Of On3dPoint) = pts
         Dim cuts As New List(Of Integer)
         If closed Then
           seq = New List(Of On3dPoint)
           For st As Integer = 0 To m
-            seq.Add(piece((corners(0) + st) Mod m))
+            seq.Add(pts((corners(0) + st) Mod m))
           Next
           For Each c As Integer In corners
             cuts.Add(c - corners(0))
@@ -216,15 +210,14 @@ Namespace RMA.OpenNURBS
       Return r
     End Function
 
-    Private Function VertexAt(ByVal p As On3dPoint, ByVal tolerance As Double) As Integer
-      For k As Integer = 0 To m_V.Count - 1
-        If m_V(k).m_point.DistanceTo(p) <= tolerance Then Return k
+    Private Sub AddVertex(ByVal p As On3dPoint, ByVal tolerance As Double)
+      For Each v As OnBrepVertex In m_V
+        If v.m_point.DistanceTo(p) <= tolerance Then Return
       Next
-      Dim v As New OnBrepVertex()
-      v.m_point = New On3dPoint(p)
-      m_V.Add(v)
-      Return m_V.Count - 1
-    End Function
+      Dim nv As New OnBrepVertex()
+      nv.m_point = New On3dPoint(p)
+      m_V.Add(nv)
+    End Sub
 
     ''' <summary>Two polylines coincide when their ends match and each point lies on the other.</summary>
     Private Shared Function Coincide(ByVal a As List(Of On3dPoint), ByVal b As List(Of On3dPoint), ByVal tolerance As Double) As Boolean
@@ -315,13 +308,12 @@ Namespace RMA.OpenNURBS
         c.m_t = New List(Of Double)(e.m_t)
         c.m_ti = New List(Of Integer)(e.m_ti)
         c.m_c3i = e.m_c3i
-        c.m_vi = CType(e.m_vi.Clone(), Integer())
         m_E.Add(c)
       Next
       m_T = New OnArray(Of OnBrepTrim)
       For Each t As OnBrepTrim In other.m_T
         Dim c As New OnBrepTrim()
-        c.m_ei = t.m_ei : c.m_fi = t.m_fi : c.m_bRev3d = t.m_bRev3d : c.m_uv = t.m_uv : c.m_brep = Me
+        c.m_fi = t.m_fi : c.m_bRev3d = t.m_bRev3d : c.m_brep = Me
         m_T.Add(c)
       Next
       m_V = New OnArray(Of OnBrepVertex)
@@ -716,15 +708,11 @@ Namespace RMA.OpenNURBS
 
     Public m_ti As New List(Of Integer)
     Public m_c3i As Integer
-    Public m_vi As Integer() = {-1, -1}
   End Class
 
   Public Class OnBrepTrim
-    Public m_ei As Integer
     Public m_bRev3d As Boolean
     Public m_fi As Integer
-    ''' <summary>The trim's polyline in the face's UV.</summary>
-    Public m_uv As List(Of On3dPoint)
     Public m_brep As IOnBrep
 
     Public ReadOnly Property Face() As OnBrepFace

@@ -178,9 +178,6 @@ Namespace RMA.OpenNURBS
       If Length() = 0 Then Return 0
       Return (t - m_t(0)) / Length()
     End Function
-    Public Function IsIncreasing() As Boolean
-      Return m_t(0) < m_t(1)
-    End Function
     Public Function MakeIncreasing() As Boolean
       If m_t(0) > m_t(1) Then
         Dim t As Double = m_t(0) : m_t(0) = m_t(1) : m_t(1) = t

@@ -48,17 +48,6 @@ Namespace RMA.OpenNURBS
       Return PointCount(0) >= 2 AndAlso PointCount(1) >= 2
     End Function
 
-    ''' <summary>True when the first and last rows of the direction coincide.</summary>
-    Public Function IsClosed(ByVal dir As Integer) As Boolean
-      Dim n As Integer = PointCount(dir) - 1
-      For k As Integer = 0 To PointCount(1 - dir) - 1
-        Dim a As On3dPoint = If(dir = 0, m_grid(0, k), m_grid(k, 0))
-        Dim b As On3dPoint = If(dir = 0, m_grid(n, k), m_grid(k, n))
-        If a.DistanceTo(b) > 1.0E-08 Then Return False
-      Next
-      Return True
-    End Function
-
     ''' <summary>Cell index and local 0..1 position of a parameter in one direction.</summary>
     Protected Shared Sub Locate(ByVal p As List(Of Double), ByVal t As Double, ByRef i As Integer, ByRef s As Double)
       i = p.Count - 2
