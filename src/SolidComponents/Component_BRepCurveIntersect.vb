@@ -143,15 +143,9 @@ Namespace SolidComponents
                 Exit Sub
             End If
 
-            ' Each curve and each point is emitted by its own SetData call, while the current
-            ' component sets whole lists.
-            For Each iCurve As OnCurve In iCurves
-                iData.SetData(0, New GH_Curve(iCurve))
-            Next
-
-            For i As Integer = 0 To iPoints.Count - 1
-                iData.SetData(1, iPoints(i))
-            Next
+            ' All overlap curves and points are set as whole lists, as the current component does.
+            iData.SetDataList(0, iCurves)
+            iData.SetDataList(1, iPoints)
         End Sub
 #End Region
 

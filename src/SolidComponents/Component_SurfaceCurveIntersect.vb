@@ -71,12 +71,11 @@ Namespace SolidComponents
                 Exit Sub
             End If
 
-            For Each iCurve As OnCurve In iCurves
-                iData.SetData(0, New GH_Curve(iCurve))
-            Next
+            iData.SetDataList(0, iCurves)
+            iData.SetDataList(1, iPoints)
+            Dim iPoint2D As New List(Of On3dPoint)
+            Dim iNormals As New List(Of On3dVector)
             For i As Integer = 0 To iPoints.Count - 1
-                iData.SetData(1, iPoints(i))
-
                 Dim U, V As Double
                 ' UV is not reported by the intersector. It is recovered by projecting each point
                 ' back onto the surface, so it depends on that closest-point result.
@@ -84,9 +83,11 @@ Namespace SolidComponents
 
                 ' Surface coordinates are packed into a point with Z = 0. For example, u = 0.25
                 ' and v = 0.5 give (0.25, 0.5, 0).
-                iData.SetData(2, New On3dPoint(U, V, 0.0))
-                iData.SetData(3, S.Surface.NormalAt(U, V))
+                iPoint2D.Add(New On3dPoint(U, V, 0.0))
+                iNormals.Add(S.Surface.NormalAt(U, V))
             Next
+            iData.SetDataList(2, iPoint2D)
+            iData.SetDataList(3, iNormals)
         End Sub
 #End Region
 

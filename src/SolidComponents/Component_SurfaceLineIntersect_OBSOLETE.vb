@@ -76,15 +76,14 @@ Namespace SolidComponents
                 Exit Sub
             End If
 
-            For Each iCurve As OnCurve In iCurves
-                iData.SetData(0, New GH_Curve(iCurve))
-            Next
+            iData.SetDataList(0, iCurves)
+            iData.SetDataList(1, iPoints)
 
-            ' Outputs 1 to 3 are set once per point in the same order, so the UV and normal items
-            ' line up with the points.
+            ' Outputs 2 and 3 are filled once per point in the same order, so the UV and normal
+            ' items line up with the points.
+            Dim iPoint2D As New List(Of On3dPoint)
+            Dim iNormals As New List(Of On3dVector)
             For i As Integer = 0 To iPoints.Count - 1
-                iData.SetData(1, iPoints(i))
-
                 Dim U, V As Double
                 ' UV is found by projecting the intersection point back onto the surface. The
                 ' normal is then evaluated at that UV.
@@ -92,9 +91,11 @@ Namespace SolidComponents
 
                 ' The UV pair is stored as a point with Z = 0, e.g. u = 1.5 and v = 2 give (1.5,
                 ' 2, 0).
-                iData.SetData(2, New On3dPoint(U, V, 0.0))
-                iData.SetData(3, S.Surface.NormalAt(U, V))
+                iPoint2D.Add(New On3dPoint(U, V, 0.0))
+                iNormals.Add(S.Surface.NormalAt(U, V))
             Next
+            iData.SetDataList(2, iPoint2D)
+            iData.SetDataList(3, iNormals)
         End Sub
 #End Region
 

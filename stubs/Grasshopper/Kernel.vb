@@ -444,6 +444,7 @@ Namespace Grasshopper.Kernel
 
       Private ReadOnly m_owner As GH_Component
       Private ReadOnly m_iteration As Integer
+      Private ReadOnly m_items As New Dictionary(Of Integer, Integer)
 
       Public Sub New(ByVal owner As GH_Component, ByVal iteration As Integer)
         m_owner = owner : m_iteration = iteration
@@ -471,23 +472,35 @@ Namespace Grasshopper.Kernel
       End Function
 
       Public Function SetData(ByVal index As Integer, ByVal data As Object) As Boolean Implements IGH_DataAccess.SetData
-        If index < 0 OrElse index >= m_owner.Params.Output.Count OrElse data Is Nothing Then Return False
-        Dim p As IGH_Param = m_owner.Params.Output(index)
-        Dim goo As IGH_Goo = p.CastToGoo(data)
-        If goo Is Nothing Then
-          m_owner.AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, String.Format("Output {0} could not take a value of type {1}", p.Name, data.GetType().Name))
-          Return False
+        Dim goo As IGH_Goo = ToGoo(index, data)
+        If goo Is Nothing Then Return False
+        Dim items As List(Of IGH_Goo) = m_owner.Params.Output(index).VolatileData
+        ' One item an output an iteration: a second call in the same iteration replaces the first.
+        If m_items.ContainsKey(index) Then
+          items(m_items(index)) = goo
+        Else
+          m_items(index) = items.Count
+          items.Add(goo)
         End If
-        p.VolatileData.Add(goo)
         Return True
       End Function
 
       Public Function SetDataList(ByVal index As Integer, ByVal data As System.Collections.IEnumerable) As Boolean Implements IGH_DataAccess.SetDataList
         If data Is Nothing Then Return False
         For Each item As Object In data
-          SetData(index, item)
+          Dim goo As IGH_Goo = ToGoo(index, item)
+          If goo IsNot Nothing Then m_owner.Params.Output(index).VolatileData.Add(goo)
         Next
         Return True
+      End Function
+
+      ''' <summary>The value as the output's goo, or Nothing (with a warning where its type doesn't fit).</summary>
+      Private Function ToGoo(ByVal index As Integer, ByVal data As Object) As IGH_Goo
+        If index < 0 OrElse index >= m_owner.Params.Output.Count OrElse data Is Nothing Then Return Nothing
+        Dim p As IGH_Param = m_owner.Params.Output(index)
+        Dim goo As IGH_Goo = p.CastToGoo(data)
+        If goo Is Nothing Then m_owner.AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, String.Format("Output {0} could not take a value of type {1}", p.Name, data.GetType().Name))
+        Return goo
       End Function
     End Class
 
