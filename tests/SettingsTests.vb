@@ -87,7 +87,7 @@ Public Class SettingsTests
     mesh.m_bRefine = True : mesh.m_bJaggedSeams = False : mesh.m_bSimplePlanes = False
     mesh.m_iGridMinCount = 3 : mesh.m_iGridMaxCount = 40 : mesh.m_fTolerance = 0.5
     mesh.m_fRefineAngle = 0.1 : mesh.m_fMinTolerance = 0.05 : mesh.m_fRelativeTolerance = 0.7
-    mesh.m_fMinEdgeLength = 0.1 : mesh.m_fMaxEdgeLength = 9
+    mesh.m_fMinEdgeLength = 0.1 : mesh.m_fMaxEdgeLength = 9 : mesh.m_fAspectRatio = 6
 
     Dim file As String = IO.Path.GetTempFileName()
     Dim chunk As New GH_TextChunk("Settings")

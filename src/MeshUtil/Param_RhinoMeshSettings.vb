@@ -58,6 +58,7 @@ Namespace MeshUtil
       GH_WindowsFormUtil.CenterFormOnCursor(dlg, True)
 
       Dim rc As System.Windows.Forms.DialogResult = dlg.ShowDialog()
+      dlg.Dispose()
       If rc = System.Windows.Forms.DialogResult.OK Then
         value = iCurrent
         Return IRhinoCommand.result.success
@@ -294,6 +295,7 @@ Namespace MeshUtil
       writer.SetDouble("RelativeTolerance", Me.m_fRelativeTolerance)
       writer.SetDouble("MinEdgeLength", Me.m_fMinEdgeLength)
       writer.SetDouble("MaxEdgeLength", Me.m_fMaxEdgeLength)
+      writer.SetDouble("AspectRatio", Me.m_fAspectRatio)
       Return True
     End Function
 
@@ -312,6 +314,8 @@ Namespace MeshUtil
       Me.m_fRelativeTolerance = reader.GetDouble("RelativeTolerance")
       Me.m_fMinEdgeLength = reader.GetDouble("MinEdgeLength")
       Me.m_fMaxEdgeLength = reader.GetDouble("MaxEdgeLength")
+      ' Documents saved before the aspect ratio was stored keep the default.
+      If reader.ItemExists("AspectRatio") Then Me.m_fAspectRatio = reader.GetDouble("AspectRatio")
       Return True
     End Function
 

@@ -48,6 +48,7 @@ Namespace GH_IO.Serialization
     Function GetBoolean(ByVal name As String) As Boolean
     Function GetInt32(ByVal name As String) As Integer
     Function GetDouble(ByVal name As String) As Double
+    Function ItemExists(ByVal name As String) As Boolean
   End Interface
 
   ''' <summary>
@@ -72,7 +73,7 @@ Namespace GH_IO.Serialization
       Return c
     End Function
 
-    Public Function ItemExists(ByVal key As String) As Boolean
+    Public Function ItemExists(ByVal key As String) As Boolean Implements GH_IReader.ItemExists
       Return m_items.Exists(Function(kv) kv.Key = key)
     End Function
 
