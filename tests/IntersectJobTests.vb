@@ -252,6 +252,14 @@ Public Class IntersectJobTests
   End Sub
 
   <Fact>
+  Public Sub CurveRegionTopology_DropsASplitOffTheDomainStartByRoundOff()
+    ' B's edge runs through A's start corner, whose event lands a round-off away from A's domain start.
+    Dim a As OnCurve = New OnCurve({New On3dPoint(1.7, 2.2, 0), New On3dPoint(10.2, 2.2, 0), New On3dPoint(10.2, 7.3, 0), New On3dPoint(1.7, 7.3, 0), New On3dPoint(1.7, 2.2, 0)})
+    Dim b As OnCurve = New OnCurve({New On3dPoint(-2.3, -1.2, 0), New On3dPoint(5.7, 5.6, 0), New On3dPoint(12.7, -1.2, 0), New On3dPoint(-2.3, -1.2, 0)})
+    Assert.Equal(2, New CurveRegionTopology(a, b).SegmentsA.Count)
+  End Sub
+
+  <Fact>
   Public Sub DuplicateBorders_KeepsOnlyNakedEdges()
     Dim a As New OnPlaneSurface(New OnPlane()), b As New OnPlaneSurface(New OnPlane())
     a.SetExtents(0, New OnInterval(0, 10)) : a.SetExtents(1, New OnInterval(0, 10))

@@ -204,13 +204,13 @@ Namespace SolidComponents
 
       'remove almost double values
       Dim tol As Double
-      ' The loop walks backwards so RemoveAt does not shift values not yet compared. Only
-      ' near-identical values are removed, such as an event at the domain start.
+      ' The loop walks backwards so RemoveAt does not shift values not yet compared. Values closer
+      ' than 1e-8 are removed, such as an event at the domain start or one off it by round-off.
       For i As Int32 = list_div_a.Count - 1 To 1 Step -1
         Dim val0 As Double = list_div_a(i)
         Dim val1 As Double = list_div_a(i - 1)
         tol = Math.Abs(val1 - val0)
-        If tol < 1.0E-17 Then
+        If tol < 1.0E-08 Then
           list_div_a.RemoveAt(i)
         End If
       Next
@@ -218,7 +218,7 @@ Namespace SolidComponents
         Dim val0 As Double = list_div_b(i)
         Dim val1 As Double = list_div_b(i - 1)
         tol = Math.Abs(val1 - val0)
-        If tol < 1.0E-17 Then
+        If tol < 1.0E-08 Then
           list_div_b.RemoveAt(i)
         End If
       Next
