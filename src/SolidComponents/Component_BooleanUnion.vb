@@ -60,7 +60,7 @@ Namespace SolidComponents
             ' usable BRep is left.
             For Each iBrep In iBreps
                 If iBrep Is Nothing Then Continue For
-                If iBrep.IsValid Then goBreps.Add(iBrep)
+                If iBrep.IsValid Then goBreps.Add(iBrep.BRep)
             Next
             If goBreps.Count = 0 Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "No BRep geometry could be reconstructed")

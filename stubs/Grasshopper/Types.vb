@@ -475,10 +475,6 @@ Namespace Grasshopper.Kernel.Types
         Return BRep.BoundingBox()
       End Get
     End Property
-
-    Public Shared Widening Operator CType(ByVal goo As GH_Brep) As OnBrep
-      Return goo.BRep
-    End Operator
   End Class
 
   ''' <summary>A box: a plane and an interval along each of its axes.</summary>
