@@ -128,6 +128,7 @@ Public Class Component_ExtrudeToPoint
         Next
 
         Dim oBrep As OnBrep = RhUtil.RhinoJoinBreps(brExtruded.ToArray, DocumentTolerance)
+        If oBrep Is Nothing Then Return Nothing
 
         ' SolidOrientation -1 means a closed solid with inward-facing normals; flipping makes them
         ' point outward.

@@ -45,6 +45,10 @@ Namespace SurfaceComponents
       ' The sign of the distance picks the side, and the offset is fitted to the document's
       ' absolute tolerance.
       Dim os As OnSurface = geom.Surface.Offset(dist.Value, RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance, min_dist)
+      If os Is Nothing Then
+        AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Offset failed")
+        Return
+      End If
 
       ' Only the first face's trims are re-applied. With Retrim off, or an untrimmed input, the
       ' bare offset surface is output.
