@@ -127,18 +127,18 @@ Namespace SolidComponents
 
       'intersection
       Dim list_boundary As New List(Of OnCurve)
-      For Each muro_A As OnBrep In reg_A
-        Dim muros_B As New List(Of OnBrep)
-        For Each muro_B As OnBrep In reg_B
+      For Each brep_A As OnBrep In reg_A
+        Dim overlaps As New List(Of OnBrep)
+        For Each brep_B As OnBrep In reg_B
           ' Pieces from one A region against all B regions are collected here. Their borders are
           ' appended per A region, so pieces from different A regions are not merged.
-          Component_CurveBooleanIntersection.RegionIntersection(muro_B, muro_A, muros_B, sol_plane)
+          Component_CurveBooleanIntersection.RegionIntersection(brep_B, brep_A, overlaps, sol_plane)
         Next
-        If muros_B.Count = 0 Then Continue For
-        Dim border_B As List(Of OnCurve) = Component_CurveBooleanUnion.DuplicateBorders(muros_B)
-        If border_B Is Nothing Then Continue For
-        If border_B.Count = 0 Then Continue For
-        list_boundary.AddRange(border_B)
+        If overlaps.Count = 0 Then Continue For
+        Dim borders As List(Of OnCurve) = Component_CurveBooleanUnion.DuplicateBorders(overlaps)
+        If borders Is Nothing Then Continue For
+        If borders.Count = 0 Then Continue For
+        list_boundary.AddRange(borders)
       Next
 
       'output
@@ -179,8 +179,8 @@ Namespace SolidComponents
 
       'POST: insane
       If xf IsNot Nothing AndAlso out_R IsNot Nothing Then
-        For Each muro As OnBrep In out_R
-          xf.MakeInsane(muro)
+        For Each overlap As OnBrep In out_R
+          xf.MakeInsane(overlap)
         Next
       End If
 

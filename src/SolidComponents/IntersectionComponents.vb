@@ -90,32 +90,32 @@ Namespace SolidComponents
             If ((icCurves IsNot Nothing) AndAlso Not FlgFirstOnly.Value) Then iData.SetDataList(0, icCurves)
 
             If (IntPts.Count > 0) Then
-                Dim Rup1 As Double
-                Dim Rvp1 As Double
+                Dim uParam As Double
+                Dim vParam As Double
 
                 If FlgFirstOnly.Value Then
                     ' The intersector gives only 3D points, so the uv values are recovered by
                     ' finding the closest point on the surface. The first event is index 0 in the
                     ' order returned.
-                    RhBRep.Surface.GetClosestPoint(IntPts(0), Rup1, Rvp1)
+                    RhBRep.Surface.GetClosestPoint(IntPts(0), uParam, vParam)
                     iData.SetData(1, IntPts(0))
                     ' The uv pair is carried as a point with z fixed at 0.
-                    iData.SetData(2, New GH_Point(Rup1, Rvp1, 0))
-                    iData.SetData(3, New GH_Vector(RhBRep.Surface.NormalAt(Rup1, Rvp1)))
+                    iData.SetData(2, New GH_Point(uParam, vParam, 0))
+                    iData.SetData(3, New GH_Vector(RhBRep.Surface.NormalAt(uParam, vParam)))
                 Else
                     iData.SetDataList(1, IntPts)
 
-                    Dim GhPpp As New List(Of GH_Point)
-                    Dim YhVvv As New List(Of GH_Vector)
+                    Dim uvPoints As New List(Of GH_Point)
+                    Dim normals As New List(Of GH_Vector)
 
-                    For Each VeP As On3dPoint In IntPts
-                        RhBRep.Surface.GetClosestPoint(VeP, Rup1, Rvp1)
-                        GhPpp.Add(New GH_Point(Rup1, Rvp1, 0.0))
-                        YhVvv.Add(New GH_Vector(RhBRep.Surface.NormalAt(Rup1, Rvp1)))
+                    For Each point As On3dPoint In IntPts
+                        RhBRep.Surface.GetClosestPoint(point, uParam, vParam)
+                        uvPoints.Add(New GH_Point(uParam, vParam, 0.0))
+                        normals.Add(New GH_Vector(RhBRep.Surface.NormalAt(uParam, vParam)))
                     Next
 
-                    iData.SetDataList(2, GhPpp)
-                    iData.SetDataList(3, YhVvv)
+                    iData.SetDataList(2, uvPoints)
+                    iData.SetDataList(3, normals)
                 End If
             End If
 
@@ -228,8 +228,8 @@ Namespace SolidComponents
 
             Dim vePoints As New ArrayOn3dPoint(500)
 
-            For Each ghCrv As OnCurve In C
-                Dim nc As OnNurbsCurve = ghCrv.NurbsCurve()
+            For Each crv As OnCurve In C
+                Dim nc As OnNurbsCurve = crv.NurbsCurve()
                 If (nc Is Nothing) Then Continue For
 
                 For i As Integer = 0 To nc.CVCount - 1
@@ -256,11 +256,11 @@ Namespace SolidComponents
             ' meet in a single plane.
             xfProjec.PlanarProjection(P)
 
-            For Each ghCrv As OnCurve In C
+            For Each crv As OnCurve In C
                 ' Open curves cannot bound a region, so they are dropped before projecting.
-                If Not (ghCrv.IsClosed) Then Continue For
+                If Not (crv.IsClosed) Then Continue For
                 ' The transform is applied to the duplicate so the input curves stay unchanged.
-                Dim rgOut As OnCurve = ghCrv.DuplicateCurve
+                Dim rgOut As OnCurve = crv.DuplicateCurve
                 rgOut.Transform(xfProjec)
                 ' A curve seen edge-on from the plane collapses on projection and is dropped by
                 ' this validity check.
@@ -277,9 +277,9 @@ Namespace SolidComponents
         Public Shared Function FillCurves(ByVal C As List(Of OnCurve)) As List(Of OnBrep)
             Dim rgFilled As New List(Of OnBrep)
 
-            For Each ghCrv As IOnCurve In C
+            For Each crv As IOnCurve In C
                 Dim brTemp() As OnBrep = Nothing
-                If (RhUtil.RhinoMakePlanarBreps(New IOnCurve() {ghCrv}, brTemp) AndAlso (brTemp IsNot Nothing)) Then rgFilled.AddRange(brTemp)
+                If (RhUtil.RhinoMakePlanarBreps(New IOnCurve() {crv}, brTemp) AndAlso (brTemp IsNot Nothing)) Then rgFilled.AddRange(brTemp)
             Next
 
 
@@ -295,15 +295,15 @@ Namespace SolidComponents
                 ' Only edges used by exactly one trim are naked outline edges; edges shared by two
                 ' faces lie inside the region and are skipped. Edges without a 3D curve (m_c3i <
                 ' 0) are skipped too.
-                For Each ghEdge As OnBrepEdge In RhBrep.m_E
-                    If ((ghEdge.m_ti.Count <> 1) OrElse (ghEdge.m_c3i < 0)) Then Continue For
+                For Each edge As OnBrepEdge In RhBrep.m_E
+                    If ((edge.m_ti.Count <> 1) OrElse (edge.m_c3i < 0)) Then Continue For
 
-                    Dim rgEdge As OnCurve = ghEdge.DuplicateCurve()
+                    Dim rgEdge As OnCurve = edge.DuplicateCurve()
 
                     ' A reversed trim and a reversed face each flip the edge direction, so when
                     ' both are set the two reversals cancel out.
-                    If (RhBrep.m_T(ghEdge.m_ti(0)).m_bRev3d) Then rgEdge.Reverse()
-                    If (RhBrep.m_T(ghEdge.m_ti(0)).Face.m_bRev) Then rgEdge.Reverse()
+                    If (RhBrep.m_T(edge.m_ti(0)).m_bRev3d) Then rgEdge.Reverse()
+                    If (RhBrep.m_T(edge.m_ti(0)).Face.m_bRev) Then rgEdge.Reverse()
 
                     icPieces.Add(rgEdge)
                 Next
