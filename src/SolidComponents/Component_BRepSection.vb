@@ -45,19 +45,19 @@ Namespace SolidComponents
         Protected Overrides Sub SolveInstance(ByVal iData As IGH_DataAccess)
             ' Declare placeholder variables and assign initial invalid data. 
             ' This way, if the input parameters fail to supply valid data, we know when to bail out.
-            Dim brEP As GH_Brep = Nothing
-            Dim gPLane As GH_Plane = Nothing
+            Dim ghBrep As GH_Brep = Nothing
+            Dim ghPlane As GH_Plane = Nothing
 
             ' Attempt to fetch data
-            If Not iData.GetData(0, brEP) Then Return
-            If Not iData.GetData(1, gPLane) Then Return
+            If Not iData.GetData(0, ghBrep) Then Return
+            If Not iData.GetData(1, ghPlane) Then Return
 
-            If Not brEP.IsValid Then Return
-            If Not gPLane.IsValid Then Return
+            If Not ghBrep.IsValid Then Return
+            If Not ghPlane.IsValid Then Return
 
             ' The plane becomes a finite plane surface sized from the BRep's bounding box, because
             ' the intersection below works between two BReps and needs a bounded second shape.
-            Dim oPlane As OnPlaneSurface = Param_Plane.PlaneThroughBox(gPLane, DirectCast(brEP, GH_GeometricGoo).Boundingbox)
+            Dim oPlane As OnPlaneSurface = Param_Plane.PlaneThroughBox(ghPlane, ghBrep.Boundingbox)
             If oPlane Is Nothing Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Section plane could not be constructed")
                 Return
@@ -71,7 +71,7 @@ Namespace SolidComponents
             Dim oPoints As On3dPointArray = New On3dPointArray()
             ' Curves and points come back through separate arguments. The intersection uses the
             ' active Rhino document tolerance.
-            If Not RhUtil.RhinoIntersectBreps(brEP.BRep, oISec, RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance, iIntrs, oPoints) Then
+            If Not RhUtil.RhinoIntersectBreps(ghBrep.BRep, oISec, RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance, iIntrs, oPoints) Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Intersection failed")
                 Return
             End If

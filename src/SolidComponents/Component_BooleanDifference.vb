@@ -61,24 +61,24 @@ Namespace SolidComponents
 
             ' Check to see if data is valid
             '------------------------------------------------------------------------
-            Dim goBreps As New List(Of OnBrep)
+            Dim brepsA As New List(Of OnBrep)
             ' Null and invalid items are dropped from both sets without a message.
             For Each iBrep As GH_Brep In brepSetA
                 If iBrep Is Nothing Then Continue For
-                If iBrep.IsValid Then goBreps.Add(iBrep.BRep)
+                If iBrep.IsValid Then brepsA.Add(iBrep.BRep)
             Next
-            Dim ttBreps As New List(Of OnBrep)
+            Dim brepsB As New List(Of OnBrep)
             For Each iBrep As GH_Brep In brepSetB
                 If iBrep Is Nothing Then Continue For
-                If iBrep.IsValid Then ttBreps.Add(iBrep.BRep)
+                If iBrep.IsValid Then brepsB.Add(iBrep.BRep)
             Next
             ' Both sets need at least one valid BRep before the call. An empty cutter set
             ' therefore gives a warning instead of returning A unchanged.
-            If goBreps.Count = 0 Then
+            If brepsA.Count = 0 Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "First BRep set is empty")
                 Return
             End If
-            If ttBreps.Count = 0 Then
+            If brepsB.Count = 0 Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Second BRep set is empty")
                 Return
             End If
@@ -86,7 +86,7 @@ Namespace SolidComponents
             Dim iDifference() As OnBrep = Nothing
             ' Both whole sets go into one call at the active Rhino document tolerance. Failure
             ' gives a warning here, not an error. hasVoids is filled but never read.
-            If Not RhUtil.RhinoBooleanDifference(goBreps.ToArray(), ttBreps.ToArray(), RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance, hasVoids, iDifference, optionalCutterKeep) Then
+            If Not RhUtil.RhinoBooleanDifference(brepsA.ToArray(), brepsB.ToArray(), RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance, hasVoids, iDifference, optionalCutterKeep) Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Boolean Difference operation failed")
                 Return
             End If

@@ -57,25 +57,25 @@ Namespace SolidComponents
 
             ' Check to see if data is valid
             '------------------------------------------------------------------------
-            Dim onBreps As New List(Of OnBrep)
+            Dim brepsA As New List(Of OnBrep)
             ' Null and invalid items are dropped from each set without a message. The checks below
             ' fire only when a set ends up empty.
             For Each iBrep As GH_Brep In brepSetA
                 If iBrep Is Nothing Then Continue For
-                If iBrep.IsValid Then onBreps.Add(iBrep.BRep)
+                If iBrep.IsValid Then brepsA.Add(iBrep.BRep)
             Next
-            Dim otBreps As New List(Of OnBrep)
+            Dim brepsB As New List(Of OnBrep)
             For Each iBrep As GH_Brep In brepSetB
                 If iBrep Is Nothing Then Continue For
-                If iBrep.IsValid Then otBreps.Add(iBrep.BRep)
+                If iBrep.IsValid Then brepsB.Add(iBrep.BRep)
             Next
             ' Both sets need at least one valid BRep. Set A is checked first, so when both sets
             ' are empty only its warning appears.
-            If onBreps.Count = 0 Then
+            If brepsA.Count = 0 Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "First BRep set is empty")
                 Return
             End If
-            If otBreps.Count = 0 Then
+            If brepsB.Count = 0 Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Second BRep set is empty")
                 Return
             End If
@@ -83,7 +83,7 @@ Namespace SolidComponents
             Dim iIntersection() As OnBrep = Nothing
             ' The sets are passed in the order A, then B. A failed call raises an error, while the
             ' union, difference and trim components only warn. hasVoids is filled but never read.
-            If Not RhUtil.RhinoBooleanIntersection(onBreps.ToArray(), otBreps.ToArray(), RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance, hasVoids, iIntersection) Then
+            If Not RhUtil.RhinoBooleanIntersection(brepsA.ToArray(), brepsB.ToArray(), RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance, hasVoids, iIntersection) Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Boolean Intersection operation failed")
                 Return
             End If

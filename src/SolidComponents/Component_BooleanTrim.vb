@@ -88,14 +88,14 @@ Namespace SolidComponents
             ' drops the faces the cutters added. The result is the shape with open holes instead
             ' of a closed difference.
             For ii = 0 To iShapes.Length - 1
-                Dim iFblo As OnBrep = iShapes(ii)
-                For jj = 0 To iFblo.m_S.Count - 1
+                Dim iShape As OnBrep = iShapes(ii)
+                For jj = 0 To iShape.m_S.Count - 1
                     For kk As Integer = 0 To iSolid.m_S.Count - 1
-                        If IsSurfaceSimilar(iFblo.m_S(jj), iSolid.m_S(kk)) Then
+                        If IsSurfaceSimilar(iShape.m_S(jj), iSolid.m_S(kk)) Then
                             ' Exit For stops at the first match, so each index is duplicated at
                             ' most once even if several original surfaces match. False means
                             ' meshes are not duplicated.
-                            oJoinArray.Add(iFblo.DuplicateFace(jj, False))
+                            oJoinArray.Add(iShape.DuplicateFace(jj, False))
                             Exit For
                         End If
                     Next

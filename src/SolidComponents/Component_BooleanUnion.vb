@@ -55,14 +55,14 @@ Namespace SolidComponents
             If Not iData.GetDataList(0, iBreps) Then Return
 
             ' Check to see if data is valid
-            Dim goBreps As New List(Of OnBrep)
+            Dim breps As New List(Of OnBrep)
             ' Null and invalid items are skipped without a message. A warning appears only when no
             ' usable BRep is left.
             For Each iBrep In iBreps
                 If iBrep Is Nothing Then Continue For
-                If iBrep.IsValid Then goBreps.Add(iBrep.BRep)
+                If iBrep.IsValid Then breps.Add(iBrep.BRep)
             Next
-            If goBreps.Count = 0 Then
+            If breps.Count = 0 Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "No BRep geometry could be reconstructed")
                 Return
             End If
@@ -72,7 +72,7 @@ Namespace SolidComponents
             ' A failed call gives a warning here, while the intersection component raises an
             ' error. The tolerance is the active Rhino document's absolute tolerance. hasVoids is
             ' filled by the call but never read.
-            If Not RhUtil.RhinoBooleanUnion(goBreps.ToArray(), RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance, hasVoids, iUnion) Then
+            If Not RhUtil.RhinoBooleanUnion(breps.ToArray(), RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance, hasVoids, iUnion) Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Boolean Union operation failed")
                 Return
             End If

@@ -45,18 +45,18 @@ Namespace SolidComponents
         Protected Overrides Sub SolveInstance(ByVal iData As IGH_DataAccess)
             ' Declare placeholder variables and assign initial invalid data. 
             ' This way, if the input parameters fail to supply valid data, we know when to bail out.
-            Dim brEP As GH_Brep = Nothing
+            Dim ghBrep As GH_Brep = Nothing
 
             ' Attempt to fetch data
-            If Not iData.GetData(0, brEP) Then Return
+            If Not iData.GetData(0, ghBrep) Then Return
             ' An invalid BRep ends the solve with no message and leaves the output empty.
-            If Not brEP.IsValid Then Return
+            If Not ghBrep.IsValid Then Return
 
             Dim iBrep As OnBrep
 
             ' The tolerance comes from the active Rhino document, not the Grasshopper document. A
             ' Nothing result is the only failure signal this call gives.
-            iBrep = RhUtil.RhinoBrepCapPlanarHoles(brEP.BRep, RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance)
+            iBrep = RhUtil.RhinoBrepCapPlanarHoles(ghBrep.BRep, RhUtil.RhinoApp.ActiveDoc.AbsoluteTolerance)
 
             If iBrep Is Nothing Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Capping algorithm failed to return a result")
