@@ -31,26 +31,26 @@ Public Class Component_ExtrudeLinear
 	End Sub
 
 	Protected Overrides Sub SolveInstance(ByVal iData As Grasshopper.Kernel.IGH_DataAccess)
-		Dim ptProfile As IGH_GeometricGoo = Nothing
+		Dim geomProfile As IGH_GeometricGoo = Nothing
 		Dim pnProfile As GH_Plane = Nothing
 		Dim lnAxis As GH_Line = Nothing
 		Dim pnAxis As GH_Plane = Nothing
 		Dim iBrep As IOnBrep
 		Dim iCurve As IOnCurve
 
-		If Not iData.GetData(0, ptProfile) Then Return
+		If Not iData.GetData(0, geomProfile) Then Return
 		If Not iData.GetData(1, pnProfile) Then Return
 		If Not iData.GetData(2, lnAxis) Then Return
 		' The result is ignored because this input may be empty.
 		iData.GetData(3, pnAxis)
 
-		If Not ptProfile.IsValid Then Return
+		If Not geomProfile.IsValid Then Return
 		If Not lnAxis.IsValid Then Return
 		If Not pnProfile.IsValid Then Return
 		' An invalid axis plane is treated as if none were given.
 		If pnAxis IsNot Nothing AndAlso Not pnAxis.IsValid Then pnAxis = Nothing
 
-		iCurve = GH_Convert.ToOnCurve_Primary(ptProfile)
+		iCurve = GH_Convert.ToOnCurve_Primary(geomProfile)
 		If iCurve IsNot Nothing Then
 			Dim brp As OnBrep = Extrude_Curve(iCurve, pnProfile, lnAxis, pnAxis)
 			If (brp Is Nothing) Then
@@ -61,7 +61,7 @@ Public Class Component_ExtrudeLinear
 			Return
 		End If
 
-		iBrep = GH_Convert.ToOnBrep_Primary(ptProfile)
+		iBrep = GH_Convert.ToOnBrep_Primary(geomProfile)
 		If iBrep IsNot Nothing Then
 			Dim brp As OnBrep = Extrude_Face(iBrep, pnProfile, lnAxis, pnAxis)
 			If brp Is Nothing Then
@@ -72,29 +72,29 @@ Public Class Component_ExtrudeLinear
 			Return
 		End If
 
-		iCurve = GH_Convert.ToOnCurve_Secondary(ptProfile)
+		iCurve = GH_Convert.ToOnCurve_Secondary(geomProfile)
 		If iCurve IsNot Nothing Then
 			Dim brp As OnBrep = Extrude_Curve(iCurve, pnProfile, lnAxis, pnAxis)
 			If (brp Is Nothing) Then
-				AddRuntimeMessage(GH_RuntimeMessageLevel.Error, String.Format("{0} could not be extruded.", ptProfile.TypeName))
+				AddRuntimeMessage(GH_RuntimeMessageLevel.Error, String.Format("{0} could not be extruded.", geomProfile.TypeName))
 			Else
 				iData.SetData(0, New Types.GH_Brep(brp))
 			End If
 			Return
 		End If
 
-		iBrep = GH_Convert.ToOnBrep_Secondary(ptProfile)
+		iBrep = GH_Convert.ToOnBrep_Secondary(geomProfile)
 		If iBrep IsNot Nothing Then
 			Dim brp As OnBrep = Extrude_Face(iBrep, pnProfile, lnAxis, pnAxis)
 			If brp Is Nothing Then
-				AddRuntimeMessage(GH_RuntimeMessageLevel.Error, String.Format("{0} could not be extruded.", ptProfile.TypeName))
+				AddRuntimeMessage(GH_RuntimeMessageLevel.Error, String.Format("{0} could not be extruded.", geomProfile.TypeName))
 			Else
 				iData.SetData(0, New Types.GH_Brep(brp))
 			End If
 			Return
 		End If
 
-		AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, String.Format("Cannot extrude {0} geometry.", ptProfile.TypeName))
+		AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, String.Format("Cannot extrude {0} geometry.", geomProfile.TypeName))
 	End Sub
 
 	''' <summary>

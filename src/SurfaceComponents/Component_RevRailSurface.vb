@@ -48,7 +48,7 @@ Public Class Component_RevRailSurface
 		' A failed sweep leaves the output empty and adds no message.
 		If Not iSweep.IsValid Then Return
 
-		Dim iBrep As OnBrep = CType(iSweep, OnGeometry).BrepForm
+		Dim iBrep As OnBrep = iSweep.BrepForm
 		' When no Brep form exists, the NURBS surface itself is sent to the output.
 		If iBrep Is Nothing Then
 			iData.SetData(0, iSweep)

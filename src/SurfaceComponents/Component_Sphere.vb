@@ -47,7 +47,7 @@ Public Class Component_Sphere
         ' or 0 still yields a sphere, just a vanishing one.
         Dim r As Double = Math.Max(g_radius.Value, 4.94E-322)
         Dim sphere As OnSphere = New OnSphere()
-        sphere.plane = CType(g_plane, OnPlane)
+        sphere.plane = g_plane
         sphere.radius = r
 
         iData.SetData(0, sphere)

@@ -88,7 +88,7 @@ Namespace SurfaceComponents
       sweep.set_m_bUsePoints(1, 0)
       sweep.m_pivot_point = perimeter.PointAtStart
       ' Trim on selects miter type 1, and off selects type 2.
-      If CBool(hasTrim.Value) Then
+      If hasTrim.Value Then
         sweep.m_miter_type = 1
       Else
         sweep.m_miter_type = 2

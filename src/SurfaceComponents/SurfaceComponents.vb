@@ -526,7 +526,7 @@ Namespace SurfaceComponents
 
       ' Abs is used because a reversed interval has a negative length. For example, (3, -2) is
       ' accepted, while (5, 5) has length 0 and is rejected.
-      If Math.Abs(CType(ixGoo, RMA.OpenNURBS.OnInterval).Length()) < 0.000000000001 OrElse Math.Abs(CType(iyGoo, RMA.OpenNURBS.OnInterval).Length()) < 0.000000000001 Then
+      If Math.Abs(ixGoo.Length()) < 0.000000000001 OrElse Math.Abs(iyGoo.Length()) < 0.000000000001 Then
         AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Plane surface cannot be constructed with zero dimensions")
         Return
       End If
