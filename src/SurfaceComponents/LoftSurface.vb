@@ -202,9 +202,9 @@ Namespace SurfaceComponents
       If Not iData.GetDataList(0, l_crvs) Then Exit Sub
 
       Dim loft_crvs = New List(Of MRhinoLoftCurve)
-      For Each gk As GH_Curve In l_crvs
-        If (gk Is Nothing) Then Continue For
-        Dim lcrv As OnCurve = gk.Curve
+      For Each lc As GH_Curve In l_crvs
+        If (lc Is Nothing) Then Continue For
+        Dim lcrv As OnCurve = lc.Curve
         If lcrv Is Nothing Then
           Me.AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "One of the profile curves failed to reconstruct")
           Continue For
